@@ -1,0 +1,126 @@
+''' <summary>
+''' Holds the pointer in screen pixels and in drawing units, plus the last snap point, and draws the
+''' pointer widget and snap marker.
+''' </summary>
+Public Class sPointerType
+    Public screenX As Integer
+    Public screenY As Integer
+    Public X As Double
+    Public Y As Double
+    Private mouseArgs As System.Windows.Forms.MouseEventArgs
+    Private transform As New sTransform
+
+    Structure sPointerWidget
+        Const OFF = 0
+        Const NORMAL = 1
+        Const CROSS = 2
+        Const PICKBOX = 3
+    End Structure
+
+    Structure sSnapType
+        Const OFF = 0
+        Const POINT = 1
+        Const ENDPOINT = 3
+        Const PERPENTICULAR = 4
+        Const NEAREST = 5
+        Const ALL = 100
+        Const TOPOPOINT = 101
+        Const INCLINOMETER = 102
+        Const SNAPTABLE = 255
+
+    End Structure
+
+    ''' <summary>
+    ''' This is the inverse of the canvas transform, with y negated because screen y grows downward.
+    ''' Example: dx 100 and scale 2 turn screenX 300 into X 100.
+    ''' </summary>
+    Public Sub setCoordsByMouse(ByVal e As System.Windows.Forms.MouseEventArgs, ByRef draw_transform As sTransform)
+        mouseArgs = e
+        screenX = e.X
+        screenY = e.Y
+        transform = draw_transform
+        X = (screenX - draw_transform.dx) / draw_transform.scale
+        Y = -(screenY - draw_transform.dy) / draw_transform.scale
+    End Sub
+
+    Public snapped As Boolean
+    Public snapX As Double
+    Public Sub setSnapPoint(ByVal pt As sVertexType)
+        If Not IsNothing(pt) Then
+            snapped = True
+            snapX = pt.x
+            snapY = pt.y
+        Else
+            snapped = False
+        End If
+    End Sub
+    Public snapY As Double
+    Public snapType As Integer
+
+    Public pointerType As Integer
+
+
+    ''' <summary>
+    ''' surf already maps drawing units, so sizes are divided by scale to stay a fixed number of
+    ''' pixels, and Y is negated back to screen direction.
+    ''' </summary>
+    Public Sub draw(ByVal surf As Drawing.Graphics)
+
+        Select Case Me.pointerType
+
+            Case sPointerWidget.CROSS
+                ' A pen width of 0 makes GDI+ draw one pixel wide at any zoom.
+                Dim roPen As New System.Drawing.Pen(Drawing.Brushes.Wheat, 0)
+                ' The arms reach 50 pixels either side of the pointer.
+                Dim roDeltaInc As Double = (50 / transform.scale)
+                surf.DrawLine(roPen, New System.Drawing.PointF(Me.X - roDeltaInc, -Me.Y), New System.Drawing.PointF(Me.X + roDeltaInc, -Me.Y))
+                surf.DrawLine(roPen, New System.Drawing.PointF(X, -Me.Y - roDeltaInc), New System.Drawing.PointF(X, -Me.Y + roDeltaInc))
+
+            Case sPointerWidget.PICKBOX
+                Dim roPen As New System.Drawing.Pen(Drawing.Brushes.Cyan, 1 / transform.scale)
+                ' The pick box is a 17 pixel square centred on the pointer.
+                Dim roDeltaInc As Double = (17 / transform.scale)
+                surf.DrawRectangles(roPen, New Drawing.RectangleF() {New Drawing.RectangleF(Me.X - roDeltaInc / 2, -Me.Y - roDeltaInc / 2, roDeltaInc, roDeltaInc)})
+        End Select
+
+
+        ' No snap marker is drawn unless setSnapPoint received a point.
+        If Not Me.snapped Then Exit Sub
+
+
+        Select Case Me.snapType
+
+            Case sSnapType.OFF
+                Exit Sub
+
+            Case sSnapType.ENDPOINT
+                Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
+                Dim roDeltaInc As Double = (15 / transform.scale)
+                Try
+                    surf.DrawRectangles(roPen2, New Drawing.RectangleF() {New Drawing.RectangleF(snapX - roDeltaInc / 2, -snapY - roDeltaInc / 2, roDeltaInc, roDeltaInc)})
+                Catch ex As Exception
+                End Try
+
+            Case sSnapType.POINT
+                Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
+                Dim roDeltaInc As Double = (5 / transform.scale)
+                Try
+                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - roDeltaInc, -snapY - roDeltaInc, 2 * roDeltaInc, 2 * roDeltaInc))
+                Catch ex As Exception
+
+                End Try
+
+            Case sSnapType.INCLINOMETER
+                Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
+                Dim roDeltaInc As Double = (15 / transform.scale)
+                Try
+                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2, -snapY - 2, 4, 4))
+                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2.5, -snapY - 2.5, 5, 5))
+                Catch ex As Exception
+
+                End Try
+
+        End Select
+    End Sub
+
+End Class
