@@ -14,6 +14,14 @@ Public Class TriangulatorConnector
     Public Event StepCompleted As Action(Of String)
     Public Event TriangulationCompleted As Action(Of sDtmLite)
 
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal _inFile As String, ByVal _outFile As String)
+        inFile = _inFile
+        outFile = _outFile
+    End Sub
+
     ''' <summary>
     ''' Batch variant that works from the inFile and outFile fields and writes its progress to the
     ''' console instead of raising events.
@@ -70,6 +78,7 @@ Public Class TriangulatorConnector
 
         RaiseEvent StepCompleted("Generating DTM" + vbNewLine)
         Dim dtmResults As sDtmLite = pr.dtm.generateDTMlite
+        RaiseEvent TriangulationCompleted(dtmResults)
 
         Return dtmResults
 
@@ -127,7 +136,10 @@ Public Class TriangulatorConnector
         Return result
     End Function
     Public Shared Function GetImportFilenameFromCommandLine() As Object
-
+        ' The first argument is the program itself.
+        Dim args() As String = Environment.GetCommandLineArgs()
+        If args.Length > 1 Then Return args(1)
+        Return Nothing
     End Function
 
     ''' <summary>

@@ -397,7 +397,7 @@ Public Class classEntitiesCollection
                 For Each ent As sTopoPointType In topoPoints
                     ' World Y is negated for drawing, so the visibility test and all labels use
                     ' -y. Points outside the clip are skipped.
-                    If surf.IsVisible(ent.position.x, -ent.position.y) Then
+                    If surf.IsVisible(CSng(ent.position.x), CSng(-ent.position.y)) Then
                         If ent.is_Station Then
                             ' The name sits 12/textscale above the point, the height at the point
                             ' and the code 12/textscale below. The three lines keep the same
@@ -748,7 +748,7 @@ Public Class classEntitiesCollection
             newBlock.addEntity(leadPlline)
             leadline = New slineType(breakPnt, endPnt, layerName)
         End If
-        newBlock.addEntity(leadline.getArrowHead(scale, 30))
+        newBlock.addEntity(leadline.getArrowHead(scale, 30, True))
         Return newBlock
     End Function
 

@@ -159,6 +159,13 @@ Public Class sCircleType
         cacheDirty = True
     End Sub
 
+    ''' <summary>
+    ''' The square around the circle, with Y its top edge, as draw places it at -Y.
+    ''' </summary>
+    Public Overrides Function getBoundBox() As RectangleF
+        Return New RectangleF(center.x - radius, center.y + radius, 2 * radius, 2 * radius)
+    End Function
+
 End Class ''class circle
 
 ''' <summary>
@@ -321,6 +328,13 @@ Public Class sArcType
         startAngle -= angleDeg : endAngle -= angleDeg
         cacheDirty = True
     End Sub
+
+    ''' <summary>
+    ''' The square around the whole circle, with Y its top edge, as DrawArc takes it at -Y.
+    ''' </summary>
+    Public Overrides Function getBoundBox() As RectangleF
+        Return New RectangleF(center.x - radius, center.y + radius, 2 * radius, 2 * radius)
+    End Function
 
 End Class ''class arc
 

@@ -381,7 +381,7 @@ Public Class classTrigonizer
         Dim totalLength As Double = segment.length
 
         ' resolutionDist must be positive, because a zero Step never ends the loop.
-        For loc = 0 To segment.length Step resolutionDist
+        For loc As Double = 0 To segment.length Step resolutionDist
             Dim pointLeft As sVertexType = segmentLeft.getPointAtDistanceFraction(loc / totalLength)
             Dim pointCenter As sVertexType = segment.getPointAtDistanceFraction(loc / totalLength)
             Dim pointRight As sVertexType = segmentRight.getPointAtDistanceFraction(loc / totalLength)

@@ -30,6 +30,14 @@ Public Class sPointerType
 
     End Structure
 
+    Enum POINTER_TYPE
+        cursor = sPointerWidget.NORMAL
+    End Enum
+
+    Enum POINTER_SNAP_TYPE
+        free = sSnapType.OFF
+    End Enum
+
     ''' <summary>
     ''' This is the inverse of the canvas transform, with y negated because screen y grows downward.
     ''' Example: dx 100 and scale 2 turn screenX 300 into X 100.

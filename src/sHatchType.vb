@@ -16,7 +16,7 @@ Public Class sHatchType
 
 
     Sub New(Optional _layer As String = "0", Optional _color As String = "ByLayer")
-
+        MyBase.New()
 
         layer = _layer
         color = _color
@@ -27,7 +27,7 @@ Public Class sHatchType
     End Sub
 
     Sub New(ByRef poly As sPolylineType)
-
+        MyBase.New()
 
         color = poly.color
         layer = poly.layer

@@ -32,7 +32,7 @@ Public Class sTextType
     Friend Overrides Function draw(ByRef surf As System.Drawing.Graphics, ByRef caller As classEntitiesCollection, ByRef scale As Double) As Boolean
         ' y is negated to match the screen's downward y axis. Only the insertion point is tested,
         ' so text whose start is off-screen is skipped even if part of it would be visible.
-        If surf.IsVisible(insertP.x, -insertP.y) Then
+        If surf.IsVisible(CSng(insertP.x), CSng(-insertP.y)) Then
             ' Saved here and restored below so the next entity is not drawn translated or rotated.
             Dim xform = surf.Transform
             Dim font = caller.getFont(ht * 1)

@@ -80,4 +80,8 @@ Public Class sTopoPointType
     Public Function getPosition() As sVertexType Implements searchableByPosition.getPosition
         Return position
     End Function
+
+    Public Overrides Function getBoundBox() As RectangleF
+        Return New RectangleF(position.x, position.y, 0, 0)
+    End Function
 End Class
