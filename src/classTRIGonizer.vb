@@ -69,7 +69,7 @@ Public Class classTrigonizer
         'Calculate intersections from vertical linear generators
         For Each genLine As slineType In generatorSurfacesVertical
             For yy = boundBox.Y To boundBox.Y + boundBox.Height Step stepVertical
-                Dim vsegm As New slineType(boundBox.X, yy, boundBox.Y + boundBox.X + boundBox.Width, yy, "0", "ByLayer")
+                Dim vsegm As New slineType(boundBox.X, yy, boundBox.X + boundBox.Width, yy, "0", "ByLayer")
                 Dim pvert As sVertexType = genLine.calcIntersectionWithLineContained(vsegm, False, 3)
                 If pvert IsNot Nothing Then importedVertices.Add(New sTopoPointType(pvert))
             Next

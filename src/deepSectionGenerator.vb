@@ -150,8 +150,8 @@ Public Class deepSectionGenerator
         ' The sweep adds a column only when a larger x arrives. The last open column is therefore
         ' added after the loop.
         If freezedPointsArray.Count > 0 Then
-            x = freezedPointsArray.Item(0).position.x
-            y = freezedPointsArray.Item(0).position.y
+            x = freezedPointsArray.Item(sortedList(0)).position.x
+            y = freezedPointsArray.Item(sortedList(0)).position.y
         End If
         For Each ix As Int32 In sortedList
             Dim iv As sVertexType = freezedPointsArray.Item(ix).position
