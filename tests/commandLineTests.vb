@@ -20,6 +20,19 @@ Public Class commandLineTests
     End Sub
 
     <Fact>
+    Public Sub aSecondImportReplacesTheFirstSection()
+        Dim drState As classdrawingUI = newCanvas()
+        drState.CLI.dispatcher("impdeep """ + samplePath + """ --nodialog")
+        Dim breaklines As Integer = projectOf(drState).dtm.breaklineEntitiesSource.Count
+        drState.CLI.dispatcher("tria")
+
+        drState.CLI.dispatcher("impdeep """ + samplePath + """ --nodialog")
+
+        Assert.Equal(breaklines, projectOf(drState).dtm.breaklineEntitiesSource.Count)
+        Assert.Empty(projectOf(drState).dtm.triangleDictionary)
+    End Sub
+
+    <Fact>
     Public Sub flipPutsTheBreaklineOnAnEdge()
         ' A rhombus whose Delaunay diagonal is the short one, with the long one a breakline.
         Dim drState As classdrawingUI = newCanvas()
