@@ -172,6 +172,9 @@ Public Class TriangulatorConnector
             End If
         End If
 
+        ' ImportDeepToProject adds breaklines to pr.dtm, so a new DTM keeps them from stacking on
+        ' an earlier import's.
+        pr.dtm = New classDTM()
         trigen = deepSectionGenerator.importFromXML(selectedFileName)
         ImportDeepToProject(pr, trigen)
     End Function

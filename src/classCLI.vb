@@ -29,12 +29,7 @@ Public Class classCLI
         Dim pr As classProject = parentProject
         Select Case tokens(0)
             Case "impdeep"
-                ' The import adds its breaklines to the DTM, so it gets a new one, as in
-                ' TriangulatorConnector.Triangulate. A cancelled dialog keeps the old one.
-                Dim previousDtm As classDTM = pr.dtm, previousGenerator As deepSectionGenerator = generator
-                pr.dtm = New classDTM
                 TriangulatorConnector.ImportDeep(pr, generator, tokens.ToArray)
-                If generator Is previousGenerator Then pr.dtm = previousDtm
             Case "tria"
                 pr.dtm.importTerrainFromPoints(pr.entities.topoPoints, False)
                 pr.dtm.Triangulate()
