@@ -39,7 +39,6 @@ Class previewForm
         drState.CLI.dispatcher("impdeep """ + fileName + """ --nodialog")
         drState.CLI.dispatcher("tria")
         drState.CLI.dispatcher("flip")
-        drState.zoomToDrawingExtends(10)
     End Sub
 
 End Class

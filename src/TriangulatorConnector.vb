@@ -172,42 +172,43 @@ Public Class TriangulatorConnector
             End If
         End If
 
+        ' A file that is no section imports nothing and keeps the old DTM, as a cancelled dialog
+        ' does.
+        trigen = deepSectionGenerator.importFromXML(selectedFileName)
+        If trigen Is Nothing Then Exit Function
         ' ImportDeepToProject adds breaklines to pr.dtm, so a new DTM keeps them from stacking on
         ' an earlier import's.
         pr.dtm = New classDTM()
-        trigen = deepSectionGenerator.importFromXML(selectedFileName)
         ImportDeepToProject(pr, trigen)
     End Function
     Public Shared Sub ImportDeepToProject(ByRef pr As classProject, ByRef trigen As deepSectionGenerator)
         If Not trigen Is Nothing Then
+            Dim tri As classTrigonizer = New classTrigonizer
+            tri.importFromDeepX(trigen)
 
-        End If
+            ' With generateSimpleDTM set, the points are taken as imported: no generation, duplicate
+            ' check, densifying, breaklines or boundary.
+            If Not trigen.generateSimpleDTM Then
+                tri.generate(trigen)
+                tri.checkDuplicatePoints()
+                tri.Densify(trigen, True, True)
+            End If
 
-        Dim tri As classTrigonizer = New classTrigonizer
-        tri.importFromDeepX(trigen)
+            tri.renum()
 
-        ' With generateSimpleDTM set, the points are taken as imported: no generation, duplicate
-        ' check, densifying, breaklines or boundary.
-        If Not trigen.generateSimpleDTM Then
-            tri.generate(trigen)
-            tri.checkDuplicatePoints()
-            tri.Densify(trigen, True, True)
-        End If
+            ' This replaces the project's topo points rather than adding to them.
+            pr.entities.topoPoints.Clear()
+            pr.entities.topoPoints.AddRange(tri.pointArray)
 
-        tri.renum()
-
-        ' This replaces the project's topo points rather than adding to them.
-        pr.entities.topoPoints.Clear()
-        pr.entities.topoPoints.AddRange(tri.pointArray)
-
-        If Not trigen.generateSimpleDTM Then
-            For Each feature As sPolylineType In tri.breaklineEntitiesSource
-                pr.dtm.addBreaklineSource(feature)
-            Next
-            ' The outer bound is set as the DTM boundary and also registered as a breakline
-            ' source.
-            pr.dtm.boundary = tri.outerBound
-            pr.dtm.addBreaklineSource(tri.outerBound)
+            If Not trigen.generateSimpleDTM Then
+                For Each feature As sPolylineType In tri.breaklineEntitiesSource
+                    pr.dtm.addBreaklineSource(feature)
+                Next
+                ' The outer bound is set as the DTM boundary and also registered as a breakline
+                ' source.
+                pr.dtm.boundary = tri.outerBound
+                pr.dtm.addBreaklineSource(tri.outerBound)
+            End If
         End If
     End Sub
 

@@ -30,6 +30,7 @@ Public Class classCLI
         Select Case tokens(0)
             Case "impdeep"
                 TriangulatorConnector.ImportDeep(pr, generator, tokens.ToArray)
+                drState.zoomToDrawingExtends(10)
             Case "tria"
                 pr.dtm.importTerrainFromPoints(pr.entities.topoPoints, False)
                 pr.dtm.Triangulate()

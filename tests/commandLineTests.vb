@@ -33,6 +33,22 @@ Public Class commandLineTests
     End Sub
 
     <Fact>
+    Public Sub aFileThatIsNoSectionLeavesTheSectionAsItWas()
+        Dim drState As classdrawingUI = newCanvas()
+        Dim pr As classProject = projectOf(drState)
+        drState.CLI.dispatcher("impdeep """ + samplePath + """ --nodialog")
+        drState.CLI.dispatcher("tria")
+        Dim points As New List(Of sTopoPointType)(pr.entities.topoPoints)
+        Dim dtm As classDTM = pr.dtm
+
+        drState.CLI.dispatcher("impdeep """ + samplePath + ".missing"" --nodialog")
+
+        Assert.Equal(points, pr.entities.topoPoints)
+        Assert.Same(dtm, pr.dtm)
+        Assert.NotEmpty(pr.dtm.triangleDictionary)
+    End Sub
+
+    <Fact>
     Public Sub flipPutsTheBreaklineOnAnEdge()
         ' A rhombus whose Delaunay diagonal is the short one, with the long one a breakline.
         Dim drState As classdrawingUI = newCanvas()
