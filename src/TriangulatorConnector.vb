@@ -35,7 +35,6 @@ Public Class TriangulatorConnector
         drState.CLI.dispatcher("impdeep """ + inFile + """ --nodialog")
         Console.Write("Importing from: " + inFile + vbNewLine)
 
-        drState.zoomToDrawingExtends(10)
         drState.updateView()
         ' Lets the preview window repaint between the long-running steps.
         Application.DoEvents()
