@@ -218,6 +218,7 @@ Friend Class accessory
 
 
         End Select
+        penMarquee.Dispose()
     End Sub
 
 End Class

@@ -324,10 +324,10 @@ Public Class classDTM
     End Sub
     Friend Sub importTerrainFromPoints(pointArray As List(Of sTopoPointType), append As Boolean)
         If append = False Then terrainIsoPoints.Clear()
-        Dim i As Integer = 0
+        Dim i As Integer = If(terrainIsoPoints.Count > 0, terrainIsoPoints.Keys.Max + 1, 0)
         For Each pt As sTopoPointType In pointArray
             Dim v As New sIsoVertex(pt)
-            ' Ids restart at 0 on every call.
+            ' Appended points take ids after the highest one present.
             v.id = i
             terrainIsoPoints.Add(v.id, v)
             i = i + 1
@@ -431,20 +431,19 @@ Public Class classDTM
                     End If
                 End If
             Next
-            ' These pairs are added inside the polyline loop, so they are only added when at least
-            ' one source polyline exists.
-            For Each dl As dtmEdge In Me.breaklinePairsSource
-
-                Dim edge As New dtmEdge(dl.v0, dl.v1)
-                Dim eKey As edgeKey = edge.getKey
-                If Not Me.breakLines.ContainsKey(eKey) Then
-                    breakLines.Add(eKey, edge)
-
-                End If
-            Next
-
-
         Next
+        ' The pairs are added once, after the source polylines, whether or not there are any.
+        For Each dl As dtmEdge In Me.breaklinePairsSource
+
+            Dim edge As New dtmEdge(dl.v0, dl.v1)
+            Dim eKey As edgeKey = edge.getKey
+            If Not Me.breakLines.ContainsKey(eKey) Then
+                breakLines.Add(eKey, edge)
+
+            End If
+        Next
+
+
         cacheDirty = True
 
         Return True
@@ -776,6 +775,7 @@ Public Class classDTM
             Next
 
         End If
+        redPen.Dispose()
 
     End Sub
     Public Sub render()
@@ -830,7 +830,7 @@ Public Class classDTM
                             layer = "I"
 
                         End If
-                        triangleEntities.addEntity(poly, False)
+                        triangleEntities.addEntity(poly, False).layer = layer
                     End If
 
                 Next
@@ -869,6 +869,7 @@ Public Class classDTM
             dtmBlock.addPolyline(bndDtm)
         End If
         dtmBlock.addSimpleBlock(triangleEntities)
+        bckBrush.Dispose() : penEdge.Dispose()
         cacheDirty = False
     End Sub
     Friend triangleEntities As sSimpleBlock
@@ -900,7 +901,7 @@ Public Class classDTM
 
         If (Math.Abs(dz) < 0.00000001) Then '/* p2[2]==p1[2] */
             hpt.name = "N/A"
-            getHtpt = hpt
+            Return hpt
         End If
         hpt.x = p1.x + (ds / dz) * (p2.x - p1.x)
         hpt.y = p1.y + (ds / dz) * (p2.y - p1.y)
@@ -909,11 +910,12 @@ Public Class classDTM
     End Function
 
     ''' <summary>
-    ''' A height exactly on a multiple returns the next multiple up, so 10.0 gives 10.5.
+    ''' A height exactly on a multiple returns the next multiple up, so 10.0 gives 10.5, and
+    ''' -0.3 gives 0.
     ''' </summary>
     Public Function getAboveIsoHt(ht As Double, isodiastash As Double) As Double
 
-        Return ht - (ht Mod isodiastash) + isodiastash
+        Return Math.Floor(ht / isodiastash) * isodiastash + isodiastash
     End Function
     ''' <summary>
     ''' The result is rounded to 0.01. A value whose hundredths exceed the Int32 range makes
@@ -925,7 +927,7 @@ Public Class classDTM
         '/*      given point with height value = ht. The isoline heights are    */
         '/*      defined as all integer multiples of isodiastash.            */
 
-        Return Convert.ToInt32((ht - (ht Mod isodiastash)) * 100) / 100
+        Return Convert.ToInt32(Math.Floor(ht / isodiastash) * isodiastash * 100) / 100
     End Function
     ''' <summary>
     ''' A height inside htMin to htMax gives scol 0 to 200, so every channel stays within 255. A
@@ -975,8 +977,8 @@ Public Class classDTM
 
     ''' <summary>
     ''' triangleNo indexes the triangulator's raw triangles, not triangleDictionary, so flips, the
-    ''' boundary and the input-point filter do not apply. Values are formatted with the current
-    ''' culture.
+    ''' boundary and the input-point filter do not apply. Values are written with a decimal
+    ''' point whatever the culture.
     ''' </summary>
     Public Function triangleToFaceDXF(triangleNo) As String
 
@@ -987,22 +989,22 @@ Public Class classDTM
         sdxf = sdxf & "  0" & lb & "3DFACE" & lb
         sdxf = sdxf & "  8" & lb & "3D_TRIANGLES" & lb
 
-        sdxf = sdxf & " 10" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v0).x.ToString & lb
-        sdxf = sdxf & " 20" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v0).y.ToString & lb
-        sdxf = sdxf & " 30" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v0).z.ToString & lb
+        sdxf = sdxf & " 10" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v0).x.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 20" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v0).y.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 30" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v0).z.ToString(Globalization.CultureInfo.InvariantCulture) & lb
 
-        sdxf = sdxf & " 11" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v1).x.ToString & lb
-        sdxf = sdxf & " 21" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v1).y.ToString & lb
-        sdxf = sdxf & " 31" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v1).z.ToString & lb
+        sdxf = sdxf & " 11" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v1).x.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 21" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v1).y.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 31" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v1).z.ToString(Globalization.CultureInfo.InvariantCulture) & lb
 
-        sdxf = sdxf & " 12" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).x.ToString & lb
-        sdxf = sdxf & " 22" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).y.ToString & lb
-        sdxf = sdxf & " 32" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).z.ToString & lb
+        sdxf = sdxf & " 12" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).x.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 22" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).y.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 32" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).z.ToString(Globalization.CultureInfo.InvariantCulture) & lb
 
         ' A 3DFACE has four corners. Repeating the third corner makes it a triangle.
-        sdxf = sdxf & " 13" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).x.ToString & lb
-        sdxf = sdxf & " 23" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).y.ToString & lb
-        sdxf = sdxf & " 33" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).z.ToString & lb
+        sdxf = sdxf & " 13" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).x.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 23" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).y.ToString(Globalization.CultureInfo.InvariantCulture) & lb
+        sdxf = sdxf & " 33" & lb & terrainIsoPoints(Me.delaunyTriangulator.triangles(triangleNo).v2).z.ToString(Globalization.CultureInfo.InvariantCulture) & lb
 
         Return sdxf
 

@@ -151,7 +151,10 @@ Public Class classEntitiesCollection
 
     Public Function getTextureBrushFromAttributes(ent As sHatchType, Optional baseScale As Double = 1) As Drawing.TextureBrush
         Dim drPen As New Drawing.Pen(Color.FromArgb(ent.fillAlpha, getDXFcolor(ent.fillColor)))
-        Dim returnBrush As New Drawing.TextureBrush(getTextureFromName(ent.pattern, drPen))
+        Dim texture As Drawing.Bitmap = getTextureFromName(ent.pattern, drPen)
+        ' The brush keeps its own copy of the tile, so the tile and the pen can go.
+        Dim returnBrush As New Drawing.TextureBrush(texture)
+        texture.Dispose() : drPen.Dispose()
         Dim scx As Double
         ' With fixedScale the pattern scale is divided by baseScale, so textureScale 2 at
         ' baseScale 4 gives 0.5.
@@ -182,6 +185,7 @@ Public Class classEntitiesCollection
                 surf.DrawLine(drPen, New Drawing.Point(5, 5), New Drawing.Point(15, 15))
                 surf.DrawLine(drPen, New Drawing.Point(15, 5), New Drawing.Point(5, 15))
         End Select
+        surf.Dispose()
         Return bmp
     End Function
 
@@ -407,13 +411,14 @@ Public Class classEntitiesCollection
                         Else
                             surf.DrawString(ent.name, f, Brushes.GreenYellow, ent.position.x, -ent.position.y - 12 / textscale)
                             If f_drawPtHt Then surf.DrawString(ent.position.z.ToString, f, Brushes.Orange, ent.position.x, -ent.position.y)
-                            surf.DrawString(ent.pcode, f, Brushes.Blue, ent.position.x, -ent.position.y + 12 / textscale)
+                            If f_drawPtCode Then surf.DrawString(ent.pcode, f, Brushes.Blue, ent.position.x, -ent.position.y + 12 / textscale)
                         End If
                         ' Each cross arm reaches r world units on either side of the point.
                         surf.DrawLine(useP, ent.position.convert2offsetScreenPointF(r, r), ent.position.convert2offsetScreenPointF(-r, -r))
                         surf.DrawLine(useP, ent.position.convert2offsetScreenPointF(r, -r), ent.position.convert2offsetScreenPointF(-r, r))
                     End If
                 Next
+                useP.Dispose() : f.Dispose()
             Else
                 ' This branch draws every topo point with no visibility test and no text.
                 For i = 0 To topoPoints.Count - 1
@@ -546,6 +551,7 @@ Public Class classEntitiesCollection
                 If Not bl Is Nothing Then addSimpleBlock(bl)
             Next
         End If
+        Return sbList
     End Function
     Public Function addHatch(ByRef ent As sHatchType) As sHatchType
         addLayer(ent.layer)
@@ -702,27 +708,28 @@ Public Class classEntitiesCollection
             Dim nLayer As sLayerClass, lw, i As Integer
             Dim lineSplit2(4) As String
 
-            While Not f2read.EndOfStream
-                line = f2read.ReadLine
-                If Left(line, 1) = "#" Then Continue While
-                lineSplit = line.Split(",")
-                If lineSplit.Length = 1 Then lineSplit = line.Split(vbTab)
-                For i = 0 To lineSplit.Length - 1
-                    lineSplit(i) = lineSplit(i).Trim
-                Next
+            Using f2read
+                While Not f2read.EndOfStream
+                    line = f2read.ReadLine
+                    If Left(line, 1) = "#" Then Continue While
+                    lineSplit = line.Split(",")
+                    If lineSplit.Length = 1 Then lineSplit = line.Split(vbTab)
+                    For i = 0 To lineSplit.Length - 1
+                        lineSplit(i) = lineSplit(i).Trim
+                    Next
 
-                nLayer = New sLayerClass(lineSplit(1), Val(lineSplit(2)), lineSplit(3))
-                nLayer.tag = lineSplit(0)
-                If Not lineSplit(4).ToUpper = "ON" Then nLayer.isLayerFrozen = False
-                ' Val reads the leading number, so "30mm" gives 30. Zero, negative or non-numeric
-                ' values keep the default weight.
-                lw = Val(lineSplit(5))
-                If lw > 0 Then
-                    nLayer.lineWeight = lw
-                End If
-                If Not returnLayers.Contains(nLayer.name) Then returnLayers.Add(nLayer, nLayer.name)
-            End While
-            f2read.Close()
+                    nLayer = New sLayerClass(lineSplit(1), Val(lineSplit(2)), lineSplit(3))
+                    nLayer.tag = lineSplit(0)
+                    If Not lineSplit(4).ToUpper = "ON" Then nLayer.isLayerON = False
+                    ' Val reads the leading number, so "30mm" gives 30. Zero, negative or non-numeric
+                    ' values keep the default weight.
+                    lw = Val(lineSplit(5))
+                    If lw > 0 Then
+                        nLayer.lineWeight = lw
+                    End If
+                    If Not returnLayers.Contains(nLayer.name) Then returnLayers.Add(nLayer, nLayer.name)
+                End While
+            End Using
             Return returnLayers
         Catch ex As Exception
             Return Nothing

@@ -103,8 +103,8 @@ Public Class sCircleType
                                       , ByRef caller As classEntitiesCollection _
                                       , ByRef scale As Double) As Boolean
 
-        ' r.Y is negated for screen use in every branch, as in drawBoundBox. The return value
-        ' is never set, so this returns False.
+        ' The top edge r.Y + r.Height is negated for screen use in every branch, as in
+        ' drawBoundBox. The return value is never set, so this returns False.
         Dim r As RectangleF = Me.getBoundBox
 
         If isFilled Then
@@ -118,23 +118,24 @@ Public Class sCircleType
                 ''2) create a ring path.
                 Dim dr As Single = isFilledInsideRadius
                 Dim gp As New GraphicsPath
-                gp.AddEllipse(r.X, -r.Y, r.Width, r.Height)
+                gp.AddEllipse(r.X, -r.Y - r.Height, r.Width, r.Height)
                 ' For the inner ellipse corner, the highest world point cy + dr becomes the
                 ' smallest screen y. With the default Alternate fill mode of GraphicsPath, the
                 ' inner ellipse is left as a hole.
                 gp.AddEllipse(CSng(center.x - dr), CSng(-(center.y + dr)), 2 * dr, 2 * dr)
                 surf.FillPath(cf, gp)
+                gp.Dispose()
 
             Else  ''default
 
                 ''3) draw circle with brush, pass the brush directly to the next function
-                surf.FillEllipse(cf, r.X, -r.Y, r.Width, r.Height)
+                surf.FillEllipse(cf, r.X, -r.Y - r.Height, r.Width, r.Height)
             End If
 
         Else
             ''ugly but fast
             Dim cp As Pen = caller.getPenFromAttributes(Me, scale)
-            surf.DrawEllipse(cp, r.X, -r.Y, r.Width, r.Height)
+            surf.DrawEllipse(cp, r.X, -r.Y - r.Height, r.Width, r.Height)
         End If
 
 
@@ -160,10 +161,10 @@ Public Class sCircleType
     End Sub
 
     ''' <summary>
-    ''' The square around the circle, with Y its top edge, as draw places it at -Y.
+    ''' The square around the circle, with Y its lowest edge, as for the other entities.
     ''' </summary>
     Public Overrides Function getBoundBox() As RectangleF
-        Return New RectangleF(center.x - radius, center.y + radius, 2 * radius, 2 * radius)
+        Return New RectangleF(center.x - radius, center.y - radius, 2 * radius, 2 * radius)
     End Function
 
 End Class ''class circle
@@ -303,7 +304,7 @@ Public Class sArcType
         Try
 
             ''To uniform with the circle method
-            surf.DrawArc(cp, bp.X, -bp.Y, bp.Width, bp.Height, SAngle, spanArc)
+            surf.DrawArc(cp, bp.X, -bp.Y - bp.Height, bp.Width, bp.Height, SAngle, spanArc)
         Catch ex As Exception
 
         End Try
@@ -330,10 +331,10 @@ Public Class sArcType
     End Sub
 
     ''' <summary>
-    ''' The square around the whole circle, with Y its top edge, as DrawArc takes it at -Y.
+    ''' The square around the whole circle, with Y its lowest edge, as for the other entities.
     ''' </summary>
     Public Overrides Function getBoundBox() As RectangleF
-        Return New RectangleF(center.x - radius, center.y + radius, 2 * radius, 2 * radius)
+        Return New RectangleF(center.x - radius, center.y - radius, 2 * radius, 2 * radius)
     End Function
 
 End Class ''class arc

@@ -170,9 +170,9 @@ Public Class classTrigonizer
                 Dim DistanceLayer As Double = Densifier.FirstLayerDistance + layerDistance * row
                 Dim SegmentLayer As slineType = seg.calcOffset(DistanceLayer)
                 Dim SegmentLayer2 As slineType = seg.calcOffset(-DistanceLayer)
-                ' CInt rounds to nearest, e.g. 10/2.25 = 4.44 gives 4. The loop below includes
-                ' both ends, so that makes 5 points per side.
-                Dim noOfVerts As Integer = CInt(Distance / layerDensity)
+                ' Rounded down after the phase, so no point passes the segment end, e.g. 10/2.25 =
+                ' 4.44 gives 4. The loop below includes both ends, so that makes 5 points per side.
+                Dim noOfVerts As Integer = Math.Floor((Distance - phase) / layerDensity)
                 For ind = 0 To noOfVerts
                     Dim fractionalDistance As Double = phase + ind * layerDensity
                     Dim pp1 As sVertexType = SegmentLayer.getPointAtDistanceFraction(fractionalDistance / Distance)
@@ -380,8 +380,9 @@ Public Class classTrigonizer
 
         Dim totalLength As Double = segment.length
 
-        ' resolutionDist must be positive, because a zero Step never ends the loop.
-        For loc As Double = 0 To segment.length Step resolutionDist
+        ' resolutionDist must be positive, because a zero Step never ends the loop. The loop stops
+        ' short of the far end, which has its points already.
+        For loc As Double = 0 To segment.length - resolutionDist / 1000 Step resolutionDist
             Dim pointLeft As sVertexType = segmentLeft.getPointAtDistanceFraction(loc / totalLength)
             Dim pointCenter As sVertexType = segment.getPointAtDistanceFraction(loc / totalLength)
             Dim pointRight As sVertexType = segmentRight.getPointAtDistanceFraction(loc / totalLength)

@@ -314,8 +314,9 @@ Public Class deepSectionGenerator
         Try
             Dim serializer As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(Me.GetType)
             Dim sw As New System.IO.StreamWriter(filename)
-            serializer.Serialize(sw, Me)
-            sw.Close()
+            Using sw
+                serializer.Serialize(sw, Me)
+            End Using
             exportToXML = True
         Catch ex As Exception
             Beep()
@@ -331,8 +332,10 @@ Public Class deepSectionGenerator
         Try
             Dim serializer As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(deepSectionGenerator))
             Dim fs As System.IO.StreamReader = New System.IO.StreamReader(filename)
-            Dim o1 As deepSectionGenerator = serializer.Deserialize(fs)
-            fs.Close()
+            Dim o1 As deepSectionGenerator
+            Using fs
+                o1 = serializer.Deserialize(fs)
+            End Using
             Return o1
         Catch ex As Exception
             Beep()

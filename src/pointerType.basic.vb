@@ -83,12 +83,14 @@ Public Class sPointerType
                 Dim roDeltaInc As Double = (50 / transform.scale)
                 surf.DrawLine(roPen, New System.Drawing.PointF(Me.X - roDeltaInc, -Me.Y), New System.Drawing.PointF(Me.X + roDeltaInc, -Me.Y))
                 surf.DrawLine(roPen, New System.Drawing.PointF(X, -Me.Y - roDeltaInc), New System.Drawing.PointF(X, -Me.Y + roDeltaInc))
+                roPen.Dispose()
 
             Case sPointerWidget.PICKBOX
                 Dim roPen As New System.Drawing.Pen(Drawing.Brushes.Cyan, 1 / transform.scale)
                 ' The pick box is a 17 pixel square centred on the pointer.
                 Dim roDeltaInc As Double = (17 / transform.scale)
                 surf.DrawRectangles(roPen, New Drawing.RectangleF() {New Drawing.RectangleF(Me.X - roDeltaInc / 2, -Me.Y - roDeltaInc / 2, roDeltaInc, roDeltaInc)})
+                roPen.Dispose()
         End Select
 
 
@@ -108,6 +110,7 @@ Public Class sPointerType
                     surf.DrawRectangles(roPen2, New Drawing.RectangleF() {New Drawing.RectangleF(snapX - roDeltaInc / 2, -snapY - roDeltaInc / 2, roDeltaInc, roDeltaInc)})
                 Catch ex As Exception
                 End Try
+                roPen2.Dispose()
 
             Case sSnapType.POINT
                 Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
@@ -117,16 +120,18 @@ Public Class sPointerType
                 Catch ex As Exception
 
                 End Try
+                roPen2.Dispose()
 
             Case sSnapType.INCLINOMETER
                 Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
                 Dim roDeltaInc As Double = (15 / transform.scale)
                 Try
-                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2, -snapY - 2, 4, 4))
-                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2.5, -snapY - 2.5, 5, 5))
+                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2 / transform.scale, -snapY - 2 / transform.scale, 4 / transform.scale, 4 / transform.scale))
+                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2.5 / transform.scale, -snapY - 2.5 / transform.scale, 5 / transform.scale, 5 / transform.scale))
                 Catch ex As Exception
 
                 End Try
+                roPen2.Dispose()
 
         End Select
     End Sub

@@ -177,6 +177,7 @@ Public MustInherit Class baseClassProject
             End Try
         End If
         flag.drawOverlays = drAxes
+        surf.Dispose()
         Return roBmp
 
     End Function
@@ -191,6 +192,7 @@ Public MustInherit Class baseClassProject
             Case ".png"
                 roBmp.Save(fname, System.Drawing.Imaging.ImageFormat.Png)
         End Select
+        roBmp.Dispose()
         Return True
     End Function
 

@@ -98,16 +98,18 @@ Public Class sAngularDimension
         If textOverride IsNot Nothing Then
             tx = textOverride
         Else
-            ' Always one decimal shown, e.g. 45.678 shows "45.7°".
-            tx = String.Format("{0:0.0}°", Math.Round(angle0, textDecimals))
+            ' textDecimals sets the decimals shown, e.g. 45.678 with 1 decimal shows "45.7°".
+            tx = Math.Round(angle0, textDecimals).ToString("F" & textDecimals) & "°"
         End If
         Dim rota As Double
         If arc1.startAngle < arc1.endAngle Then rota = (90 + arc1.startAngle + angle0) Mod 360 Else rota = (90 + arc1.startAngle + angle0 / 2) Mod 360
         Dim pt As sVertexType = angleVertex.themA_deg(rota, dimOffset + textHeight)
         Dim a1 As Double = angleVertex.ThemBproper(ray1Vertex).getAngleDeg(), a2 As Double = angleVertex.ThemBproper(ray2Vertex).getAngleDeg()
 
-        ' The text direction is the mean of the two ray angles, e.g. 30 and 90 give 60.
+        ' The text direction is the mean of the two ray angles, e.g. 30 and 90 give 60, taken
+        ' across the zero direction where the rays lie more than 180 apart: 350 and 20 give 5.
         Dim adde As Double = a1 + (a2 - a1) / 2
+        If Math.Abs(a2 - a1) > 180 Then adde = (adde + 180) Mod 360
         Dim txtRot As Double = 360 - adde
         Dim doffset1 As Double = dimOffset + 0.3 * textHeight
         ' For a direction in the left half, the text is turned 180° and set one text height

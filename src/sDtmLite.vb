@@ -99,8 +99,9 @@ Public Class sDtmLite
         Try
             mySerializer = New XmlSerializer(Me.GetType())
             myStream = New StreamWriter(filename)
-            mySerializer.Serialize(myStream, Me)
-            myStream.Close()
+            Using myStream
+                mySerializer.Serialize(myStream, Me)
+            End Using
         Catch ex As Exception
             Beep()
         End Try
@@ -114,8 +115,9 @@ Public Class sDtmLite
         Try
             mySerializer = New XmlSerializer(Me.GetType())
             myStream = New StreamReader(filename)
-            importedSDtmLite = DirectCast(mySerializer.Deserialize(myStream), sDtmLite)
-            myStream.Close()
+            Using myStream
+                importedSDtmLite = DirectCast(mySerializer.Deserialize(myStream), sDtmLite)
+            End Using
 
             ' The dictionary is Friend and so not serialized, hence the rebuild below; ids are not
             ' renumbered here.

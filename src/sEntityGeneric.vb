@@ -44,9 +44,9 @@ Public Class sEntityGeneric
         Try
             Dim myRect As RectangleF = getBoundBox() ' called only when/where required. 
             Dim currentPen As Pen = caller.getPenFromAttributes(Me, scale)
-            ' World Y grows upward and screen Y grows downward, so the box's Y is negated while
-            ' width and height keep their sign.
-            surf.DrawRectangle(currentPen, myRect.X, -myRect.Y, myRect.Width, myRect.Height)
+            ' World Y grows upward and screen Y grows downward, so the box's top edge, Y + Height,
+            ' is negated while width and height keep their sign.
+            surf.DrawRectangle(currentPen, myRect.X, -myRect.Y - myRect.Height, myRect.Width, myRect.Height)
         Catch ex As Exception
 
         End Try

@@ -70,7 +70,7 @@ Public Class sLinearDimension
 
     ''' <summary>
     ''' The box covers only the offset dimension line, not extension lines or text. It is built
-    ''' once, while boundBox is Nothing, and then returned as is.
+    ''' while boundBox is Nothing, and moving, rotating or a new offset clears it.
     ''' </summary>
     Public Overrides Function getBoundBox() As RectangleF
 
@@ -127,6 +127,7 @@ Public Class sLinearDimension
         Next
         ' Makes the next draw rebuild the cached entities.
         cacheDirty = True
+        boundBox = Nothing
     End Sub
 
     Friend Overrides Sub rotateDeg(angleDeg As Double)
@@ -134,6 +135,7 @@ Public Class sLinearDimension
             ver.rotateDeg(angleDeg)
         Next
         cacheDirty = True
+        boundBox = Nothing
     End Sub
 
     ''' <summary>
@@ -144,9 +146,9 @@ Public Class sLinearDimension
     ''' ignored by ALLIGNED type dimensions
     ''' </remarks>
     Public Function setOffsetFromThroughPoint(ByRef throughVertex As sVertexType, extraOffset As Double) As Double
-        ' For aligned orientation ret stays 0, so dimOffset becomes 0. Vertical example: mid x 5,
+        ' For aligned orientation ret keeps the present dimOffset. Vertical example: mid x 5,
         ' through x 2, extra 0.5 gives 2.5.
-        Dim ret As Double
+        Dim ret As Double = dimOffset
         Dim middlepoint As sVertexType = getMidPoint()
         Select Case orientation
             Case LD_orientation_ALLIGNED 'do nothing
@@ -156,6 +158,8 @@ Public Class sLinearDimension
                 ret = throughVertex.y - middlepoint.y + extraOffset
         End Select
         dimOffset = ret
+        cacheDirty = True
+        boundBox = Nothing
         Return ret
     End Function
 
@@ -211,9 +215,8 @@ Public Class sLinearDimension
             ' Uses ln1, so vertical and horizontal dimensions show the projected length, not the
             ' point-to-point distance.
             Dim overall As Double = ln1.length
-            ' The format always shows two decimals; textDecimals only rounds first, e.g. 3.46 with
-            ' 0 decimals shows "3.00".
-            pt1 = String.Format("{0:0.00}", Math.Round(overall, textDecimals))
+            ' textDecimals sets the decimals shown, e.g. 3.46 with 0 decimals shows "3".
+            pt1 = Math.Round(overall, textDecimals).ToString("F" & textDecimals)
         End If
         Dim linu1 As slineType
         ' Estimated text width, e.g. height 0.5 and "12.34" gives 0.5*5*0.7 = 1.75.

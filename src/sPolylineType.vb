@@ -396,7 +396,8 @@ Public Class sPolylineType
 				splitCount += 1
 			End If
 		Next
-		If polyList.Count = 0 Then
+		If polyList.Count < 2 Then
+			polyList.Clear()
 			polyList.Add(Me)
 			Return polyList
 		End If
@@ -585,9 +586,9 @@ Public Class sPolylineType
 			For q = 0 To 0
 				Dim points = calcIntersectPointsWithLine(offsetHatchLine)
 				If points.Count > 1 Then
-					' Sorted by x and paired as enter and exit points; an odd last point gets no
-					' line.
-					points.Sort(Function(p1, p2) p1.x.CompareTo(p2.x))
+					' Sorted along the hatch line and paired as enter and exit points; an odd last
+					' point gets no line.
+					points.Sort(Function(p1, p2) Math.Sign((p1.x - p2.x) * Math.Sin(angleDeg * Math.PI / 180) + (p1.y - p2.y) * Math.Cos(angleDeg * Math.PI / 180)))
 					For idx = 0 To points.Count - 1 Step 2
 						If idx + 1 < points.Count Then
 							Dim tmpLine = New slineType(points.Item(idx), points.Item(idx + 1), "0", "ByLayer")
@@ -621,6 +622,7 @@ Public Class sPolylineType
 			vert.y += dy
 			vert.z += dz
 		Next
+		cacheDirty = True
 	End Sub
 
 	Friend Overrides Sub rotateDeg(ByVal angleDeg As Double)

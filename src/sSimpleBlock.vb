@@ -68,8 +68,8 @@ Public Class sSimpleBlock
         p_temp.addVertex(New sVertexType(x + width, y + height))
         p_temp.addVertex(New sVertexType(x, y + height))
         p_temp.closed = True 'close
-        ' keepLayer is left False, so the polyline ends up on the block layer, not on layerName.
-        Me.addEntity(p_temp)
+        ' keepLayer is set, so the polyline stays on layerName rather than the block layer.
+        Me.addEntity(p_temp, True)
         Return p_temp
     End Function
     Private Sub recalcBound(ByRef minX As Double, ByRef maxX As Double, ByRef minY As Double, ByRef maxY As Double, tempbound As RectangleF)

@@ -50,6 +50,7 @@ Public Class sTable
     ''' </summary>
     Friend Sub addRow(ByVal stringArray As String())
         tableContents.Add(stringArray)
+        cacheDirty = True
     End Sub
 
     Friend Function getHeight() As Double

@@ -40,19 +40,19 @@ Public Class sTopoPointType
         Dim DXF As String = ""
         DXF += "  0" & s & "TEXT" & s
         DXF += "  8" & s & "ONOM_SHM" & s
-        DXF += " 10" & s & position.x.ToString & s
-        DXF += " 20" & s & position.y.ToString & s
-        DXF += " 30" & s & position.z.ToString & s
+        DXF += " 10" & s & position.x.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += " 20" & s & position.y.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += " 30" & s & position.z.ToString(Globalization.CultureInfo.InvariantCulture) & s
         DXF += " 40" & s & "0.5" & s
         DXF += "  1" & s & " " & name & s
 
         DXF += "  0" & s & "TEXT" & s
         DXF += "  8" & s & "HT" & s
-        DXF += " 10" & s & position.x.ToString & s
-        DXF += " 20" & s & (position.y - 1).ToString & s
-        DXF += " 30" & s & position.z.ToString & s
+        DXF += " 10" & s & position.x.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += " 20" & s & (position.y - 1).ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += " 30" & s & position.z.ToString(Globalization.CultureInfo.InvariantCulture) & s
         DXF += " 40" & s & "0.5" & s
-        DXF += "  1" & s & "" & position.z.ToString & s
+        DXF += "  1" & s & "" & position.z.ToString(Globalization.CultureInfo.InvariantCulture) & s
 
 
         Return DXF

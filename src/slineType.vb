@@ -104,12 +104,12 @@ Public Class slineType
         ' LINE entity: group 8 holds the layer, 10/20/30 the start and 11/21/31 the end.
         DXF += "  0" & s & "LINE" & s
         DXF += "  8" & s & layer & s
-        DXF += "  10" & s & vertex(0).x.ToString & s
-        DXF += "  20" & s & vertex(0).y.ToString & s
-        DXF += "  30" & s & vertex(0).z.ToString & s
-        DXF += "  11" & s & vertex(1).x.ToString & s
-        DXF += "  21" & s & vertex(1).y.ToString & s
-        DXF += "  31" & s & vertex(1).z.ToString & s
+        DXF += "  10" & s & vertex(0).x.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += "  20" & s & vertex(0).y.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += "  30" & s & vertex(0).z.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += "  11" & s & vertex(1).x.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += "  21" & s & vertex(1).y.ToString(Globalization.CultureInfo.InvariantCulture) & s
+        DXF += "  31" & s & vertex(1).z.ToString(Globalization.CultureInfo.InvariantCulture) & s
         Return DXF
     End Function
 
@@ -250,6 +250,7 @@ Public Class slineType
             Dim dist1 As Double = vertex(1).distanceToVertex(IntersectionVertex)
             ' Only the nearer endpoint moves onto the intersection; on a tie, vertex(1) moves.
             If dist0 < dist1 Then vertex(0) = IntersectionVertex Else vertex(1) = IntersectionVertex
+            Return True
         Else
             Return (False)
         End If

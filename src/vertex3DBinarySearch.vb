@@ -174,6 +174,8 @@ Class vertex3DBinarySearch
     End Function
     ''' <summary>
     ''' Corners may come in either order. x and y use a 0.01 tolerance, z the 0.0001 default.
+    ''' Each axis is searched from the middle of its range, so a point anywhere in the range starts
+    ''' the hits, not only one at the lowest corner.
     ''' </summary>
     Friend Function findPointsInRange(ByRef p1 As sVertexType, p2 As sVertexType, flag3Dsearch As Boolean) As List(Of Integer)
         Dim minX As Double = Math.Min(p1.x, p2.x)
@@ -183,10 +185,10 @@ Class vertex3DBinarySearch
         Dim minZ As Double = Math.Min(p1.z, p2.z)
         Dim maxZ As Double = Math.Max(p1.z, p2.z)
 
-        Dim xlist = Me.findAllMatchingIndexRange(minX, maxX, 0, Nothing, 0.01)
-        Dim xylist = Me.findAllMatchingIndexRange(minY, maxY, 1, xlist, 0.01)
+        Dim xlist = Me.findAllMatchingIndexRange((minX + maxX) / 2, (minX + maxX) / 2, 0, Nothing, (maxX - minX) / 2 + 0.01)
+        Dim xylist = Me.findAllMatchingIndexRange((minY + maxY) / 2, (minY + maxY) / 2, 1, xlist, (maxY - minY) / 2 + 0.01)
         If flag3Dsearch Then
-            Return Me.findAllMatchingIndexRange(minZ, maxZ, 2, xylist)
+            Return Me.findAllMatchingIndexRange((minZ + maxZ) / 2, (minZ + maxZ) / 2, 2, xylist, (maxZ - minZ) / 2 + 0.0001)
         Else
             Return xylist
         End If
