@@ -151,9 +151,9 @@ Public MustInherit Class baseClassProject
     End Function
 
     Friend Function getViewportBitmap(ByVal vport As sViewport, ByVal pixelWidth As Integer, ByVal pixelHeight As Integer) As Bitmap
-        Dim roBmp As New Bitmap(pixelWidth, pixelHeight)
+        Dim bmp As New Bitmap(pixelWidth, pixelHeight)
 
-        Dim surf As Graphics = Graphics.FromImage(roBmp)
+        Dim surf As Graphics = Graphics.FromImage(bmp)
         Dim drAxes As Boolean = flag.drawOverlays
         ' Overlays and viewport frames are kept out of the picture; the flag is restored
         ' afterwards.
@@ -178,21 +178,21 @@ Public MustInherit Class baseClassProject
         End If
         flag.drawOverlays = drAxes
         surf.Dispose()
-        Return roBmp
+        Return bmp
 
     End Function
 
     Friend Function exportViewportAsBitmap(ByVal fname As String, ByVal vport As sViewport, ByVal pixelWidth As Integer, ByVal pixelHeight As Integer) As Boolean
-        Dim roBmp As Bitmap = getViewportBitmap(vport, pixelWidth, pixelHeight)
+        Dim bmp As Bitmap = getViewportBitmap(vport, pixelWidth, pixelHeight)
         ' Only .jpg and .png are written, matched without regard to case; other extensions write
         ' nothing and still return True.
         Select Case Right(fname, 4).ToLower
             Case ".jpg"
-                roBmp.Save(fname, System.Drawing.Imaging.ImageFormat.Jpeg)
+                bmp.Save(fname, System.Drawing.Imaging.ImageFormat.Jpeg)
             Case ".png"
-                roBmp.Save(fname, System.Drawing.Imaging.ImageFormat.Png)
+                bmp.Save(fname, System.Drawing.Imaging.ImageFormat.Png)
         End Select
-        roBmp.Dispose()
+        bmp.Dispose()
         Return True
     End Function
 

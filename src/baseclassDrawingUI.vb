@@ -46,15 +46,15 @@ Public MustInherit Class baseclassDrawingUI
     End Sub
 
     Public Sub drawing_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim roMatrix = New Matrix()
+        Dim matrix = New Matrix()
         ' Append applies the steps in code order: rotate about the pointer, then scale, then
         ' offset. No y flip is made here; the drawing code negates y itself.
-        roMatrix.RotateAt(draw_transform.rot, New Point(pointer.screenX, pointer.screenY), MatrixOrder.Append)
+        matrix.RotateAt(draw_transform.rot, New Point(pointer.screenX, pointer.screenY), MatrixOrder.Append)
 
-        roMatrix.Scale(draw_transform.scale, draw_transform.scale, MatrixOrder.Append)
-        roMatrix.Translate(draw_transform.dx, draw_transform.dy, MatrixOrder.Append)
+        matrix.Scale(draw_transform.scale, draw_transform.scale, MatrixOrder.Append)
+        matrix.Translate(draw_transform.dx, draw_transform.dy, MatrixOrder.Append)
 
-        e.Graphics.Transform = roMatrix
+        e.Graphics.Transform = matrix
         parentProject.draw(e.Graphics)
         ' Extras are drawn after the project so they sit on top.
         Me.drawing_ExtraPaint(e.Graphics)
@@ -86,11 +86,11 @@ Public MustInherit Class baseclassDrawingUI
             updateView()
         End If
         isDoubleclick = False
-        Dim roDeltaTime As TimeSpan = Now.Subtract(Me.last_button_time)
+        Dim deltaTime As TimeSpan = Now.Subtract(Me.last_button_time)
 
         ' This is measured from the previous mouse-up, so last_button_time is set only after
         ' clickManager has seen this click.
-        If roDeltaTime.TotalMilliseconds < baseclassDrawingUI.DOUBLE_CLICK_INTERVAL Then
+        If deltaTime.TotalMilliseconds < baseclassDrawingUI.DOUBLE_CLICK_INTERVAL Then
             isDoubleclick = True
         End If
 
@@ -108,21 +108,21 @@ Public MustInherit Class baseclassDrawingUI
         ' The pointer uses the offset from before this move's pan.
         pointer.setCoordsByMouse(e, draw_transform)
 
-        Dim roRedraw As Boolean = False
+        Dim redraw As Boolean = False
 
-        If CLI.inCommand Then roRedraw = True
+        If CLI.inCommand Then redraw = True
 
         If parentProject.prState.flag_onPan And flagAllowPan Then
             draw_transform.dx = delta_transform.dx + e.X - startX
             draw_transform.dy = delta_transform.dy + e.Y - startY
-            roRedraw = True
+            redraw = True
         End If
 
         ' Or, not OrElse, so the override runs on every move even when a redraw is already due.
-        roRedraw = roRedraw Or drawing_ExtraActions_MouseMove(sender, e)
+        redraw = redraw Or drawing_ExtraActions_MouseMove(sender, e)
 
         updateStatusBar(sender, e)
-        If roRedraw Then updateView()
+        If redraw Then updateView()
     End Sub
 
     Public Sub drawing_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -171,7 +171,7 @@ Public MustInherit Class baseclassDrawingUI
         flagKeyDownCTRL = e.Control
 
 
-        Dim roDeltaPan As Double = 5
+        Dim deltaPan As Double = 5
 
         Select Case e.KeyCode
             Case Windows.Forms.Keys.Space
@@ -198,16 +198,16 @@ Public MustInherit Class baseclassDrawingUI
 
             Case Windows.Forms.Keys.Left
                 ' Moves the drawing 5 drawing units on screen, whatever the zoom.
-                draw_transform.dx += roDeltaPan * draw_transform.scale
+                draw_transform.dx += deltaPan * draw_transform.scale
                 updateView()
             Case Windows.Forms.Keys.Right
-                draw_transform.dx -= roDeltaPan * draw_transform.scale
+                draw_transform.dx -= deltaPan * draw_transform.scale
                 updateView()
             Case Windows.Forms.Keys.Up
-                draw_transform.dy += roDeltaPan * draw_transform.scale
+                draw_transform.dy += deltaPan * draw_transform.scale
                 updateView()
             Case Windows.Forms.Keys.Down
-                draw_transform.dy -= roDeltaPan * draw_transform.scale
+                draw_transform.dy -= deltaPan * draw_transform.scale
                 updateView()
         End Select
     End Sub

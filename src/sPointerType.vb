@@ -78,19 +78,19 @@ Public Class sPointerType
 
             Case sPointerWidget.CROSS
                 ' A pen width of 0 makes GDI+ draw one pixel wide at any zoom.
-                Dim roPen As New System.Drawing.Pen(Drawing.Brushes.Wheat, 0)
+                Dim pen As New System.Drawing.Pen(Drawing.Brushes.Wheat, 0)
                 ' The arms reach 50 pixels either side of the pointer.
-                Dim roDeltaInc As Double = (50 / transform.scale)
-                surf.DrawLine(roPen, New System.Drawing.PointF(Me.X - roDeltaInc, -Me.Y), New System.Drawing.PointF(Me.X + roDeltaInc, -Me.Y))
-                surf.DrawLine(roPen, New System.Drawing.PointF(X, -Me.Y - roDeltaInc), New System.Drawing.PointF(X, -Me.Y + roDeltaInc))
-                roPen.Dispose()
+                Dim size As Double = (50 / transform.scale)
+                surf.DrawLine(pen, New System.Drawing.PointF(Me.X - size, -Me.Y), New System.Drawing.PointF(Me.X + size, -Me.Y))
+                surf.DrawLine(pen, New System.Drawing.PointF(X, -Me.Y - size), New System.Drawing.PointF(X, -Me.Y + size))
+                pen.Dispose()
 
             Case sPointerWidget.PICKBOX
-                Dim roPen As New System.Drawing.Pen(Drawing.Brushes.Cyan, 1 / transform.scale)
+                Dim pen As New System.Drawing.Pen(Drawing.Brushes.Cyan, 1 / transform.scale)
                 ' The pick box is a 17 pixel square centred on the pointer.
-                Dim roDeltaInc As Double = (17 / transform.scale)
-                surf.DrawRectangles(roPen, New Drawing.RectangleF() {New Drawing.RectangleF(Me.X - roDeltaInc / 2, -Me.Y - roDeltaInc / 2, roDeltaInc, roDeltaInc)})
-                roPen.Dispose()
+                Dim size As Double = (17 / transform.scale)
+                surf.DrawRectangles(pen, New Drawing.RectangleF() {New Drawing.RectangleF(Me.X - size / 2, -Me.Y - size / 2, size, size)})
+                pen.Dispose()
         End Select
 
 
@@ -104,34 +104,34 @@ Public Class sPointerType
                 Exit Sub
 
             Case sSnapType.ENDPOINT
-                Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
-                Dim roDeltaInc As Double = (15 / transform.scale)
+                Dim pen As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
+                Dim size As Double = (15 / transform.scale)
                 Try
-                    surf.DrawRectangles(roPen2, New Drawing.RectangleF() {New Drawing.RectangleF(snapX - roDeltaInc / 2, -snapY - roDeltaInc / 2, roDeltaInc, roDeltaInc)})
+                    surf.DrawRectangles(pen, New Drawing.RectangleF() {New Drawing.RectangleF(snapX - size / 2, -snapY - size / 2, size, size)})
                 Catch ex As Exception
                 End Try
-                roPen2.Dispose()
+                pen.Dispose()
 
             Case sSnapType.POINT
-                Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
-                Dim roDeltaInc As Double = (5 / transform.scale)
+                Dim pen As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
+                Dim size As Double = (5 / transform.scale)
                 Try
-                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - roDeltaInc, -snapY - roDeltaInc, 2 * roDeltaInc, 2 * roDeltaInc))
+                    surf.DrawEllipse(pen, New Drawing.RectangleF(snapX - size, -snapY - size, 2 * size, 2 * size))
                 Catch ex As Exception
 
                 End Try
-                roPen2.Dispose()
+                pen.Dispose()
 
             Case sSnapType.INCLINOMETER
-                Dim roPen2 As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
-                Dim roDeltaInc As Double = (15 / transform.scale)
+                Dim pen As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
+                Dim size As Double = (15 / transform.scale)
                 Try
-                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2 / transform.scale, -snapY - 2 / transform.scale, 4 / transform.scale, 4 / transform.scale))
-                    surf.DrawEllipse(roPen2, New Drawing.RectangleF(snapX - 2.5 / transform.scale, -snapY - 2.5 / transform.scale, 5 / transform.scale, 5 / transform.scale))
+                    surf.DrawEllipse(pen, New Drawing.RectangleF(snapX - 2 / transform.scale, -snapY - 2 / transform.scale, 4 / transform.scale, 4 / transform.scale))
+                    surf.DrawEllipse(pen, New Drawing.RectangleF(snapX - 2.5 / transform.scale, -snapY - 2.5 / transform.scale, 5 / transform.scale, 5 / transform.scale))
                 Catch ex As Exception
 
                 End Try
-                roPen2.Dispose()
+                pen.Dispose()
 
         End Select
     End Sub
