@@ -148,15 +148,15 @@ Public Class TriangulatorConnector
     Public Shared Function ImportDeep(ByRef parentProject As classProject, ByRef trigen As deepSectionGenerator, ByVal tokens() As String) As Object
         Dim pr As classProject = parentProject
         Dim selectedFileName As String
-        Dim OpenFileDialog As OpenFileDialog = New OpenFileDialog()
-        OpenFileDialog.Filter = "TRIGEN Files (*.trigen)|*.trigen|XML Files (*.xml)|*.xml|All Files (*.*)|*.*"
+        Dim openFileDlg As OpenFileDialog = New OpenFileDialog()
+        openFileDlg.Filter = "TRIGEN Files (*.trigen)|*.trigen|XML Files (*.xml)|*.xml|All Files (*.*)|*.*"
 
         Dim initFile As String
         If tokens.Count > 1 Then
             initFile = tokens(1)
             If File.Exists(initFile) Then
-                OpenFileDialog.InitialDirectory = Path.GetDirectoryName(initFile)
-                OpenFileDialog.FileName = Path.GetFileName(initFile)
+                openFileDlg.InitialDirectory = Path.GetDirectoryName(initFile)
+                openFileDlg.FileName = Path.GetFileName(initFile)
             End If
         End If
 
@@ -164,8 +164,8 @@ Public Class TriangulatorConnector
             ' With --nodialog, the path must be the second token.
             selectedFileName = tokens(1)
         Else
-            If OpenFileDialog.ShowDialog() = DialogResult.OK Then
-                selectedFileName = OpenFileDialog.FileName
+            If openFileDlg.ShowDialog() = DialogResult.OK Then
+                selectedFileName = openFileDlg.FileName
             Else
                 Exit Function
             End If

@@ -58,15 +58,15 @@ Friend Class accessory
     ''' ignored and cmdStep stays unchanged.
     ''' </summary>
     Friend Function removeVertex(Optional ByVal pos As Long = -1) As Long
-        Dim dummyStep As Long
+        Dim index As Long
         If pos = -1 Then
-            dummyStep = tempVertexList.Count - 1
+            index = tempVertexList.Count - 1
         Else
-            dummyStep = pos
+            index = pos
         End If
         If cmdStep > 0 Then
             Try
-                tempVertexList.RemoveAt(dummyStep)
+                tempVertexList.RemoveAt(index)
                 cmdStep -= 1
             Catch ex As Exception
             End Try

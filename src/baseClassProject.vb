@@ -141,12 +141,12 @@ Public MustInherit Class baseClassProject
         ' These are the window corners in drawing units; because y is flipped, the bottom-right
         ' corner gives the lowest y. Example: scale 2, dx 0, dy 600 and a window of 800x600 give
         ' origin (0, 0), width 400 and height 300.
-        Dim p_ As Drawing.PointF = drstate.translateScreenCoord(0, 0)
-        Dim p__ As Drawing.PointF = drstate.translateScreenCoord(drstate.w_width, drstate.w_height)
-        vport.origin.x = p_.X
-        vport.width = Math.Abs(p__.X - p_.X)
-        vport.height = Math.Abs(p__.Y - p_.Y)
-        vport.origin.y = p__.Y
+        Dim topLeft As Drawing.PointF = drstate.translateScreenCoord(0, 0)
+        Dim bottomRight As Drawing.PointF = drstate.translateScreenCoord(drstate.w_width, drstate.w_height)
+        vport.origin.x = topLeft.X
+        vport.width = Math.Abs(bottomRight.X - topLeft.X)
+        vport.height = Math.Abs(bottomRight.Y - topLeft.Y)
+        vport.origin.y = bottomRight.Y
         Return vport
     End Function
 
@@ -154,7 +154,7 @@ Public MustInherit Class baseClassProject
         Dim bmp As New Bitmap(pixelWidth, pixelHeight)
 
         Dim surf As Graphics = Graphics.FromImage(bmp)
-        Dim drAxes As Boolean = flag.drawOverlays
+        Dim overlaysFlag As Boolean = flag.drawOverlays
         ' Overlays and viewport frames are kept out of the picture; the flag is restored
         ' afterwards.
         flag.drawOverlays = False
@@ -176,7 +176,7 @@ Public MustInherit Class baseClassProject
 
             End Try
         End If
-        flag.drawOverlays = drAxes
+        flag.drawOverlays = overlaysFlag
         surf.Dispose()
         Return bmp
 

@@ -21,7 +21,7 @@ Public Class sCircleType
     ''' Declared without a type, so it holds an Object, and draw converts it to Single. A value
     ''' above 0 is the radius of the hole in a filled ring; 0 or less fills a solid disk.
     ''' </summary>
-    Friend isFilledInsideRadius = 0 ''as value, not an extra generalisation. 
+    Friend filledInsideRadius = 0 ''as value, not an extra generalisation. 
     '' create margins when the entity is filled with colored rings.
 
     Friend cacheDirty As Boolean = True
@@ -114,9 +114,9 @@ Public Class sCircleType
                          (Me.color, Me.layer, 255)
 
             ' A value greater than 0 draws a ring; anything else draws a solid disk.
-            If isFilledInsideRadius > 0 Then
+            If filledInsideRadius > 0 Then
                 ''2) create a ring path.
-                Dim dr As Single = isFilledInsideRadius
+                Dim dr As Single = filledInsideRadius
                 Dim gp As New GraphicsPath
                 gp.AddEllipse(r.X, -r.Y - r.Height, r.Width, r.Height)
                 ' For the inner ellipse corner, the highest world point cy + dr becomes the

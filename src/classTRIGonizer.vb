@@ -33,14 +33,14 @@ Public Class classTrigonizer
                 ' visited twice, as A,B and then B,A, so each crossing is added twice.
                 ' checkDuplicatePoints removes the copies.
                 If A Is B Then Continue For
-                Dim noo1 As Integer = A.maxVertex - 1
+                Dim lastSeg1 As Integer = A.maxVertex - 1
                 ' A closed polyline has one more segment index, the one that closes it.
-                If A.closed Then noo1 += 1
-                For indexseg1 As Integer = 0 To noo1
+                If A.closed Then lastSeg1 += 1
+                For indexseg1 As Integer = 0 To lastSeg1
                     Dim seg1 As slineType = A.getSegmentFromIndex(indexseg1)
-                    Dim noo2 As Integer = B.maxVertex - 1
-                    If B.closed Then noo2 += 1
-                    For indexseg2 As Integer = 0 To noo2
+                    Dim lastSeg2 As Integer = B.maxVertex - 1
+                    If B.closed Then lastSeg2 += 1
+                    For indexseg2 As Integer = 0 To lastSeg2
                         Dim seg2 As slineType = B.getSegmentFromIndex(indexseg2)
                         Dim newVertex As sVertexType = seg1.calcIntersectionWithLineContained(seg2, True, 3)
                         If newVertex IsNot Nothing Then
@@ -147,8 +147,8 @@ Public Class classTrigonizer
         Dim LinearPoints As New List(Of sTopoPointType)
         For Each Densifier As deepSectionGenerator.LinearDensifier In deepGenerator.densifiers
             Dim seg As New slineType(Densifier.startPoint, Densifier.endPoint, "0", "ByLayer")
-            Dim ByeAngle As sPolar = Densifier.endPoint.ThemBproper(Densifier.startPoint)
-            Dim Distance As Double = ByeAngle.distance
+            Dim endToStart As sPolar = Densifier.endPoint.ThemBproper(Densifier.startPoint)
+            Dim Distance As Double = endToStart.distance
             Dim firstDensity As Double = Densifier.FirstLayerDensity
             Dim generateSingleLayerForEven As Boolean = False
             Dim phase As Double = 0
@@ -190,13 +190,13 @@ Public Class classTrigonizer
                     ' point.
                     Dim AngularStepRad As Double = 4 * layerDensity / (DistanceLayer * Math.PI)
                     If Densifier.generateRadialStart Then
-                        Dim pNewsS As sVertexType = Densifier.startPoint.themA_rad(ByeAngle.getAngleRad, DistanceLayer)
+                        Dim pNewsS As sVertexType = Densifier.startPoint.themA_rad(endToStart.getAngleRad, DistanceLayer)
                         LinearPoints.Add(New sTopoPointType(pNewsS))
                     End If
                     If Densifier.generateRadialEnd Then
                         ' The end cap is turned by π from the start cap, so the two caps point
                         ' in opposite directions.
-                        Dim pNewsE As sVertexType = Densifier.endPoint.themA_rad(ByeAngle.getAngleRad + Math.PI, DistanceLayer)
+                        Dim pNewsE As sVertexType = Densifier.endPoint.themA_rad(endToStart.getAngleRad + Math.PI, DistanceLayer)
                         LinearPoints.Add(New sTopoPointType(pNewsE))
                     End If
                     ' The upper limit stops 1.05 steps short of π/2, which leaves a margin for
@@ -204,18 +204,18 @@ Public Class classTrigonizer
                     ' above.
                     For indAngular As Double = AngularStepRad To Math.PI / 2 - AngularStepRad * 1.05 Step AngularStepRad
                         If Densifier.generateRadialStart Then
-                            Dim pNews As sVertexType = Densifier.startPoint.themA_rad(ByeAngle.getAngleRad - indAngular, DistanceLayer)
+                            Dim pNews As sVertexType = Densifier.startPoint.themA_rad(endToStart.getAngleRad - indAngular, DistanceLayer)
                             LinearPoints.Add(New sTopoPointType(pNews))
                             If Densifier.generateBothSides Then
-                                Dim pNewsB As sVertexType = Densifier.startPoint.themA_rad(ByeAngle.getAngleRad + indAngular, DistanceLayer)
+                                Dim pNewsB As sVertexType = Densifier.startPoint.themA_rad(endToStart.getAngleRad + indAngular, DistanceLayer)
                                 LinearPoints.Add(New sTopoPointType(pNewsB))
                             End If
                         End If
                         If Densifier.generateRadialEnd Then
-                            Dim pNews As sVertexType = Densifier.endPoint.themA_rad(ByeAngle.getAngleRad + indAngular - Math.PI, DistanceLayer)
+                            Dim pNews As sVertexType = Densifier.endPoint.themA_rad(endToStart.getAngleRad + indAngular - Math.PI, DistanceLayer)
                             LinearPoints.Add(New sTopoPointType(pNews))
                             If Densifier.generateBothSides Then
-                                Dim pNewsB As sVertexType = Densifier.endPoint.themA_rad(ByeAngle.getAngleRad - indAngular + Math.PI, DistanceLayer)
+                                Dim pNewsB As sVertexType = Densifier.endPoint.themA_rad(endToStart.getAngleRad - indAngular + Math.PI, DistanceLayer)
                                 LinearPoints.Add(New sTopoPointType(pNewsB))
                             End If
                         End If

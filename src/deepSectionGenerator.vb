@@ -116,9 +116,9 @@ Public Class deepSectionGenerator
                     Dim rsegment As slineType = rpp.getSegmentFromIndex(r)
                     For s As Int32 = 0 To srp.maxVertex - 1
                         Dim ssegment As slineType = srp.getSegmentFromIndex(s)
-                        Dim Interseciton As sVertexType = rsegment.calcIntersectionWithLineContained(ssegment, True, 3)
-                        If Not Interseciton Is Nothing Then
-                            Dim newPoint As New sTopoPointType(Interseciton)
+                        Dim intersection As sVertexType = rsegment.calcIntersectionWithLineContained(ssegment, True, 3)
+                        If Not intersection Is Nothing Then
+                            Dim newPoint As New sTopoPointType(intersection)
                             freezedPointsArray.Add(newPoint)
                         End If
                     Next
@@ -222,15 +222,15 @@ Public Class deepSectionGenerator
         ' envelopeLeft must have at least one vertex. The left side wall runs from piBottom up to
         ' the first outline point.
         Dim sidewall0 As New slineType(piLeft, piBottom, piLeft, envelopeLeft.vertex(0).y, "0", "ByLayer")
-        Dim sidewall1x As Double
-        ' sidewall1x holds a y value: the height of the last outline point on whichever side is
+        Dim sidewall1Top As Double
+        ' The right side wall runs from piBottom up to the last outline point on whichever side is
         ' the rightmost part of the top. maxVertex is read here as the last vertex index.
         If useRightWall Then
-            sidewall1x = envelopeRight.vertex(envelopeRight.maxVertex).y
+            sidewall1Top = envelopeRight.vertex(envelopeRight.maxVertex).y
         Else
-            sidewall1x = envelopeMid.vertex(envelopeMid.maxVertex).y
+            sidewall1Top = envelopeMid.vertex(envelopeMid.maxVertex).y
         End If
-        Dim sidewall1 As New slineType(piRight, piBottom, piRight, sidewall1x, "0", "ByLayer")
+        Dim sidewall1 As New slineType(piRight, piBottom, piRight, sidewall1Top, "0", "ByLayer")
 
         generatorSurfacesVertical.Add(sidewall0)
         generatorSurfacesVertical.Add(sidewall1)
@@ -332,11 +332,11 @@ Public Class deepSectionGenerator
         Try
             Dim serializer As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(deepSectionGenerator))
             Dim fs As System.IO.StreamReader = New System.IO.StreamReader(filename)
-            Dim o1 As deepSectionGenerator
+            Dim generator As deepSectionGenerator
             Using fs
-                o1 = serializer.Deserialize(fs)
+                generator = serializer.Deserialize(fs)
             End Using
-            Return o1
+            Return generator
         Catch ex As Exception
             Beep()
             Return Nothing

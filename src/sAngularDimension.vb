@@ -133,7 +133,7 @@ Public Class sAngularDimension
         Dim ln As New slineType(ver1, ver2, "0", "ByLayer")
 
         Dim extAngle As Double = 45
-        Dim algnment As Integer = 10
+        Dim alignment As Integer = 10
         Dim firstoffset As Double, secondoffset As Double
         firstoffset = 0 : secondoffset = 0
 
@@ -141,12 +141,12 @@ Public Class sAngularDimension
         ' the text goes horizontal, shifts down and, past 180°, left. The end strokes also flip
         ' side.
         If ln.length < tx.Length * textHeight * 0.7 Then
-            algnment = 1 : firstoffset = textHeight / 2
+            alignment = 1 : firstoffset = textHeight / 2
             If adde > 180 Then secondoffset = tx.Length * textHeight * 0.7
             txtRot = 0 : extAngle = -extAngle
         End If
         textEnt = New sTextType(tx, pt.x - secondoffset, pt.y - firstoffset, textHeight, txtRot, layer, color)
-        textEnt.alignment = algnment
+        textEnt.alignment = alignment
         Dim lineX0 As New slineType(ver1, ver1.themA_deg(a1 - 180 - extAngle, sizee), "DIMENSIONS")
         Dim lineX1 As New slineType(ver1, ver1.themA_deg(a1 + extAngle, sizee), "DIMENSIONS")
         lines.Add(lineX0) : lines.Add(lineX1)

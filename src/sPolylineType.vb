@@ -521,11 +521,11 @@ Public Class sPolylineType
 			' half circle.
 			Dim theta As Double = Math.Abs(4 * Math.Atan(v0.bulge))
 			Dim avgTheta_deg As Double = 180 * theta / Math.PI
-			' threshold is the sagitta, |bulge| × chord / 2; a chord of 10 with bulge 1 gives 5.
-			Dim threshold As Double = Math.Abs(v0.bulge * cord / 2)
-			' cD is the arc radius, chord / (2·sin(2·atan(bulge))); a chord of 10 with bulge 1
+			' sagitta is |bulge| × chord / 2; a chord of 10 with bulge 1 gives 5.
+			Dim sagitta As Double = Math.Abs(v0.bulge * cord / 2)
+			' arcRadius is chord / (2·sin(2·atan(bulge))); a chord of 10 with bulge 1
 			' gives 5.
-			Dim cD As Double = Math.Abs(cord / (2 * Math.Sin(2 * Math.Atan(v0.bulge)) / 2)) / 2
+			Dim arcRadius As Double = Math.Abs(cord / (2 * Math.Sin(2 * Math.Atan(v0.bulge)) / 2)) / 2
 			If CWCC Then
 				arc_endAngle_rad = psPolar.getAngleRad() - Math.PI / 2.0
 			Else
@@ -533,14 +533,14 @@ Public Class sPolylineType
 			End If
 			' The centre sits off the chord midpoint by radius minus sagitta, perpendicular to the
 			' chord; for bulge 1 that offset is 0 and the centre is the midpoint.
-			Dim arcCp As sVertexType = psMidPnt.themA_rad(arc_endAngle_rad, cD - threshold)
+			Dim arcCp As sVertexType = psMidPnt.themA_rad(arc_endAngle_rad, arcRadius - sagitta)
 			Dim p1 As sPolar = arcCp.ThemBproper(v0)
 			Dim arc_StartAngle_deg As Double = p1.getAngleDeg
 			Dim arc_Sweep_deg As Single = avgTheta_deg
 
 			Dim DrawAxis As Single = arc_StartAngle_deg - 90
 			If DrawAxis < 0.0! Then DrawAxis += 360.0!
-			Dim rct As New RectangleF(arcCp.x - cD, arcCp.y - cD, cD * 2, cD * 2)
+			Dim rct As New RectangleF(arcCp.x - arcRadius, arcCp.y - arcRadius, arcRadius * 2, arcRadius * 2)
 			' If AddArc throws, this segment is left out of the path and the rest is still built.
 			Try
 				If CWCC Then

@@ -42,18 +42,18 @@ Public Class sTextType
             If Not rotation = 0 Then surf.RotateTransform(-Val(rotation))
             Dim bsh As SolidBrush = caller.getBrushFromColor(color, layer, 255)
             Dim SF As System.Drawing.SizeF = surf.MeasureString(text, font, New PointF(0, 0), StringFormat.GenericTypographic)
-            Dim XXX As Single = 0
+            Dim offsetX As Single = 0
             If alignment = ALIGN_BOTTOM_CENTER Then
-                XXX = -SF.Width / 2
+                offsetX = -SF.Width / 2
             ElseIf alignment = ALIGN_BOTTOM_RIGHT Then
                 ' 1.1 moves the text a further tenth of its width to the left of the insertion
                 ' point.
-                XXX = -SF.Width * 1.1
+                offsetX = -SF.Width * 1.1
             End If
             Try
                 ' Lifts the string by 0.815 of its measured height so its lower part sits at the
                 ' insertion point rather than its top.
-                surf.DrawString(text, font, bsh, XXX, -SF.Height * 0.815#)
+                surf.DrawString(text, font, bsh, offsetX, -SF.Height * 0.815#)
             Catch ex As Exception
 
             End Try

@@ -163,19 +163,19 @@ Public Class slineType
             Dim xmax As Double = Math.Max(vertex(0).x, vertex(1).x)
             Dim ymax As Double = Math.Max(vertex(0).y, vertex(1).y)
 
-            Dim containstedX As Boolean = (xmin <= intersectingVertex.x) And (intersectingVertex.x <= xmax)
-            Dim containstedY As Boolean = (ymin <= intersectingVertex.y) And (intersectingVertex.y <= ymax)
-            Dim containstedXandY As Boolean = containstedX And containstedY
+            Dim containedX As Boolean = (xmin <= intersectingVertex.x) And (intersectingVertex.x <= xmax)
+            Dim containedY As Boolean = (ymin <= intersectingVertex.y) And (intersectingVertex.y <= ymax)
+            Dim containedXandY As Boolean = containedX And containedY
 
             Dim xminX As Double
             Dim yminX As Double
             Dim xmaxX As Double
             Dim ymaxX As Double
 
-            Dim containstedXX As Boolean
-            Dim containstedYX As Boolean
+            Dim containedXX As Boolean
+            Dim containedYX As Boolean
 
-            Dim containstedXandYX As Boolean
+            Dim containedXandYX As Boolean
             If containedInXlineToo Then
 
                 xminX = Math.Min(xLine.vertex(0).x, xLine.vertex(1).x)
@@ -183,14 +183,14 @@ Public Class slineType
                 xmaxX = Math.Max(xLine.vertex(0).x, xLine.vertex(1).x)
                 ymaxX = Math.Max(xLine.vertex(0).y, xLine.vertex(1).y)
 
-                containstedXX = (xminX <= intersectingVertex.x) And (intersectingVertex.x <= xmaxX)
-                containstedYX = (yminX <= intersectingVertex.y) And (intersectingVertex.y <= ymaxX)
+                containedXX = (xminX <= intersectingVertex.x) And (intersectingVertex.x <= xmaxX)
+                containedYX = (yminX <= intersectingVertex.y) And (intersectingVertex.y <= ymaxX)
 
-                containstedXandYX = containstedXX And containstedYX
+                containedXandYX = containedXX And containedYX
 
             Else
                 ' With containedInXlineToo off, any point on xLine's infinite extent is accepted.
-                containstedXandYX = True
+                containedXandYX = True
             End If
             If Not (includesVertices = slineType.INCLUDE_BOTH) Then
 
@@ -207,7 +207,7 @@ Public Class slineType
 
             End If
 
-            If containstedXandY And containstedXandYX Then
+            If containedXandY And containedXandYX Then
                 Return intersectingVertex
             Else
                 Return Nothing
