@@ -96,8 +96,7 @@ Public Class TriangulatorConnector
 
         drState.CLI.dispatcher("tria")
         drState.CLI.dispatcher("flip")
-        Dim dtmliteResults As sDtmLite = pr.dtm.generateDTMlite()
-        Return dtmliteResults
+        Return pr.dtm.generateDTMlite()
     End Function
 
     'Outsourced dxView functions

@@ -45,8 +45,7 @@ Friend Class accessory
         ' -1).
         Dim outArr(0 To tempVertexList.Count - 1) As PointF
         For i As Integer = 0 To tempVertexList.Count - 1
-            Dim newPointF As New PointF(tempVertexList(i).x, -tempVertexList(i).y)
-            outArr(i) = newPointF
+            outArr(i) = New PointF(tempVertexList(i).x, -tempVertexList(i).y)
         Next
         Return outArr
     End Function

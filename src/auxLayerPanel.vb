@@ -64,7 +64,7 @@ Public Class auxLayerPanel : Implements IDisposable
         Me.layersPanel.Focus()
     End Sub
     Public Sub layerToggle(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim cb As CheckBox = CType(sender, CheckBox)
+        Dim cb As CheckBox = sender
         Dim tempLayer As sLayerClass = Me.layersCol(cb.Text)
         ' The checkbox state is ignored: a visible layer becomes off and frozen, any other state
         ' becomes on and unfrozen.

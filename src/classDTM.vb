@@ -57,8 +57,7 @@ Public Class classDTM
         ''' MemberwiseClone is shallow, so the clone shares the membership lists with the original.
         ''' </summary>
         Friend Function clone() As sIsoVertex
-            Dim sIso As sIsoVertex = MemberwiseClone()
-            Return sIso
+            Return MemberwiseClone()
         End Function
 
         ''' <summary>
@@ -90,8 +89,7 @@ Public Class classDTM
         End Sub
         Friend Function getEdgeLine(ByRef terrainPoints As Dictionary(Of Integer, classDTM.sIsoVertex)) As slineType
             If v0 < 0 Or v1 < 0 Then Return Nothing
-            Dim sline As New slineType(terrainPoints.Item(v0), terrainPoints(v1), "TRIANGLES", 5)
-            Return sline
+            Return New slineType(terrainPoints.Item(v0), terrainPoints(v1), "TRIANGLES", 5)
         End Function
         Friend Function addToTriangle(index As Integer) As Boolean
             ' Returns False when the id is already present or both slots are full, so a third
@@ -102,8 +100,7 @@ Public Class classDTM
             Return True
         End Function
         Friend Function getKey() As edgeKey
-            Dim eKey As New edgeKey(v0, v1)
-            Return eKey
+            Return New edgeKey(v0, v1)
         End Function
         Friend Function removeFromTriangle(index As Integer) As Boolean
             If trig(0) = index Then
@@ -780,9 +777,6 @@ Public Class classDTM
     End Sub
     Public Sub render()
         dtmBlock = New classEntitiesCollection
-        Dim bckBrush As New SolidBrush(Color.DeepSkyBlue)
-        Dim fileMode As FillMode = FillMode.Winding
-        Dim penEdge As New Pen(Drawing.Color.FromArgb(255, 100, 100, 80), 0)
         triangleEntities = New sSimpleBlock("TRIANGLES", "ByLayer")
         For Each pBreak As sPolylineType In Me.breaklineEntitiesSource
             dtmBlock.addPolyline(pBreak)
@@ -869,7 +863,6 @@ Public Class classDTM
             dtmBlock.addPolyline(bndDtm)
         End If
         dtmBlock.addSimpleBlock(triangleEntities)
-        bckBrush.Dispose() : penEdge.Dispose()
         cacheDirty = False
     End Sub
     Friend triangleEntities As sSimpleBlock
@@ -937,8 +930,7 @@ Public Class classDTM
     Public Function getColorBetween(ht As Double, htMin As Double, htMax As Double) As SolidBrush
 
         Dim scol As Integer = 200 * ((ht - htMin) / (htMax - htMin))
-        Dim sc As SolidBrush = New SolidBrush(Color.FromArgb(255, scol + 20, scol + 50, scol))
-        Return sc
+        Return New SolidBrush(Color.FromArgb(255, scol + 20, scol + 50, scol))
     End Function
 
     Const epsilon As Double = 0.0000001

@@ -377,8 +377,6 @@ Public Class classEntitiesCollection
 
 
     Public Sub drawPoints(ByRef surf As Drawing.Graphics, ByRef state As classDisplayState)
-        Dim r As Double = 0.1
-        Dim ua As Drawing.Pen
         For Each ent As sPointType In points
             If shouldDraw(ent) Then ent.draw(surf, Me, state.textscale)
         Next
@@ -473,13 +471,11 @@ Public Class classEntitiesCollection
         Next
     End Sub
     Public Sub drawArcs(ByRef surf As Drawing.Graphics, ByRef state As classDisplayState)
-        Dim ua As Drawing.Pen
         For Each ent In arcs
             If shouldDraw(ent) Then ent.draw(surf, Me, state.textscale)
         Next
     End Sub
     Public Sub drawCircles(ByRef surf As Drawing.Graphics, ByRef state As classDisplayState)
-        Dim ua As Drawing.Pen
         For Each ent In circles
             If shouldDraw(ent) Then ent.draw(surf, Me, state.textscale)
         Next
@@ -676,7 +672,7 @@ Public Class classEntitiesCollection
     ''' Returns the live collection, not a copy.
     ''' </summary>
     Friend Function importLayerCollection(ByRef importLayers As Collection, replaceAll As Boolean, updateExisting As Boolean) As Collection
-        Dim existingLayer As sLayerClass, importLayer As sLayerClass, newLayer As sLayerClass
+        Dim existingLayer As sLayerClass, importLayer As sLayerClass
         If replaceAll Then layers.Clear()
         For Each cLayer In importLayers
             importLayer = cLayer
@@ -706,7 +702,6 @@ Public Class classEntitiesCollection
             Dim returnLayers As New Collection
             Dim line As String, lineSplit() As String, f2read As New IO.StreamReader(filename)
             Dim nLayer As sLayerClass, lw, i As Integer
-            Dim lineSplit2(4) As String
 
             Using f2read
                 While Not f2read.EndOfStream

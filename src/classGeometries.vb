@@ -48,7 +48,7 @@ Public Class sCircleType
     Friend Function intersectWithCirce(ByRef interCircle As sCircleType) As List(Of sVertexType)
         '' circle 1 is THIS, circle 2 is interCircle
         Dim x0 As Double, x2 As Double, y0 As Double, y2 As Double, r0 As Double, r2 As Double, d As Double
-        Dim a As Double, b As Double, c As Double, H As Double, m As Double, x1 As Double, y1 As Double
+        Dim a As Double, H As Double, x1 As Double, y1 As Double
         Dim pm1 As sVertexType, pm2 As sVertexType, cPts As List(Of sVertexType)
 
         x0 = center.x : y0 = center.y : r0 = radius
@@ -293,8 +293,8 @@ Public Class sArcType
         Dim cp As Pen = caller.getPenFromAttributes(Me, scale)
         ' Graphics.DrawArc counts degrees clockwise from the screen X axis, and 180 -
         ' startAngle turns the stored angle into that count, e.g. startAngle 30 gives 150.
-        SAngle = CSng(180 - Me.startAngle)
-        spanArc = CSng(Me.endAngle - Me.startAngle)
+        SAngle = 180 - Me.startAngle
+        spanArc = Me.endAngle - Me.startAngle
         ''invert coordinates as in windows.
         If SAngle < 0 Then SAngle += 360
         ' The sweep is kept positive: start 300 and end 30 give -270, which wraps to 90.

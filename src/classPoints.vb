@@ -33,8 +33,7 @@ Public Class sVertexType
     ''' copy shares nothing with the source.
     ''' </summary>
     Friend Function clone() As sVertexType
-        Dim copy As sVertexType = CType(Me.MemberwiseClone(), sVertexType)
-        Return copy
+        Return MemberwiseClone()
     End Function
 
 #End Region
@@ -149,8 +148,7 @@ Public Class sVertexType
     ''' <remarks></remarks>
     Friend Function convert2screenPointF() As PointF
         '' z is neglected. y is inverted. 
-        Dim sp As New PointF(x, -y)
-        Return sp
+        Return New PointF(x, -y)
     End Function
 
     ''' <summary>
@@ -161,10 +159,9 @@ Public Class sVertexType
     ''' <remarks></remarks>
     Friend Function convert2offsetScreenPointF(ByVal dx As Double, dy As Double) As PointF
         '' z is neglected. y is inverted. 
-        Dim sp As New PointF(x + dx, -y - dy)
         ' This is the same as shifting y by dy and then inverting: x=3, y=5, dx=1, dy=2 gives
         ' (4,-7). The result is narrowed to Single.
-        Return sp
+        Return New PointF(x + dx, -y - dy)
     End Function
 
     Friend Function distanceToVertex(ByRef p2 As sVertexType) As Double
@@ -397,8 +394,7 @@ Public Class sPolylineVertexType
     ''' Drops bulge and widths.
     ''' </summary>
     Friend Function toVertex() As sVertexType
-        Dim tVertex As New sVertexType(x, y, z)
-        Return tVertex
+        Return New sVertexType(x, y, z)
     End Function
 
     ''' <summary>

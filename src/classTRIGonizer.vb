@@ -435,8 +435,7 @@ Public Class sDtmVertexL
     Function clone() As sDtmVertexL
         ' MemberwiseClone is a shallow copy: id, name and base fields are copied, and
         ' reference-type members are shared.
-        Dim newVert As sDtmVertexL = MyBase.MemberwiseClone
-        Return newVert
+        Return MyBase.MemberwiseClone
     End Function
 
 End Class

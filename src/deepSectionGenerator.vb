@@ -74,8 +74,7 @@ Public Class deepSectionGenerator
         End Sub
 
         Public Function getPointByIndex(ByVal index As Int32) As searchableByPosition Implements vertexProvider.getPointByIndex
-            Dim point As searchableByPosition = points(index)
-            Return point
+            Return points(index)
         End Function
 
         Public Function getPointIndicesList() As List(Of Int32) Implements vertexProvider.getPointIndicesList

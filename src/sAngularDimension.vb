@@ -120,14 +120,13 @@ Public Class sAngularDimension
         ' The arc ends, where the end marks are drawn.
         Dim ver1 As sVertexType = angleVertex.themA_deg(a1, dimOffset)
         Dim ver2 As sVertexType = angleVertex.themA_deg(a2, dimOffset)
-        Dim sizee As Double = textHeight
         ' Marks across each arc end along its ray, 3 * textHeight long. The next pair are shorter
         ' marks at the vertex.
-        Dim line0 As New slineType(ver1.themA_deg(a1 - 180, sizee * 1.5), ver1.themA_deg(a1, sizee * 1.5), "DIMENSIONS", "ByLayer")
-        Dim line1 As New slineType(ver2.themA_deg(a2 - 180, sizee * 1.5), ver2.themA_deg(a2, sizee * 1.5), "DIMENSIONS", "ByLayer")
+        Dim line0 As New slineType(ver1.themA_deg(a1 - 180, textHeight * 1.5), ver1.themA_deg(a1, textHeight * 1.5), "DIMENSIONS", "ByLayer")
+        Dim line1 As New slineType(ver2.themA_deg(a2 - 180, textHeight * 1.5), ver2.themA_deg(a2, textHeight * 1.5), "DIMENSIONS", "ByLayer")
         lines.Add(line0) : lines.Add(line1)
-        Dim line2 As New slineType(angleVertex.themA_deg(a1 - 180, sizee / 2), angleVertex.themA_deg(a1, sizee / 2), "DIMENSIONS", "ByLayer")
-        Dim line3 As New slineType(angleVertex.themA_deg(a2 - 180, sizee / 2), angleVertex.themA_deg(a2, sizee / 2), "DIMENSIONS", "ByLayer")
+        Dim line2 As New slineType(angleVertex.themA_deg(a1 - 180, textHeight / 2), angleVertex.themA_deg(a1, textHeight / 2), "DIMENSIONS", "ByLayer")
+        Dim line3 As New slineType(angleVertex.themA_deg(a2 - 180, textHeight / 2), angleVertex.themA_deg(a2, textHeight / 2), "DIMENSIONS", "ByLayer")
         lines.Add(line2) : lines.Add(line3)
         ' The chord between arc ends only decides whether the text fits.
         Dim ln As New slineType(ver1, ver2, "0", "ByLayer")
@@ -147,11 +146,11 @@ Public Class sAngularDimension
         End If
         textEnt = New sTextType(tx, pt.x - secondoffset, pt.y - firstoffset, textHeight, txtRot, layer, color)
         textEnt.alignment = alignment
-        Dim lineX0 As New slineType(ver1, ver1.themA_deg(a1 - 180 - extAngle, sizee), "DIMENSIONS")
-        Dim lineX1 As New slineType(ver1, ver1.themA_deg(a1 + extAngle, sizee), "DIMENSIONS")
+        Dim lineX0 As New slineType(ver1, ver1.themA_deg(a1 - 180 - extAngle, textHeight), "DIMENSIONS")
+        Dim lineX1 As New slineType(ver1, ver1.themA_deg(a1 + extAngle, textHeight), "DIMENSIONS")
         lines.Add(lineX0) : lines.Add(lineX1)
-        Dim line01 As New slineType(ver2, ver2.themA_deg(a2 - 180 + extAngle, sizee), "DIMENSIONS")
-        Dim line11 As New slineType(ver2, ver2.themA_deg(a2 - extAngle, sizee), "DIMENSIONS")
+        Dim line01 As New slineType(ver2, ver2.themA_deg(a2 - 180 + extAngle, textHeight), "DIMENSIONS")
+        Dim line11 As New slineType(ver2, ver2.themA_deg(a2 - extAngle, textHeight), "DIMENSIONS")
         lines.Add(line01) : lines.Add(line11)
         cacheDirty = False
     End Sub

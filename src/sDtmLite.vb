@@ -23,9 +23,9 @@ Public Class sDtmLite
         Next
 
         For Each triangle In triangleList
-            Dim indexA As Integer = CInt(triangle.v0)
-            Dim indexB As Integer = CInt(triangle.v1)
-            Dim indexC As Integer = CInt(triangle.v2)
+            Dim indexA As Integer = triangle.v0
+            Dim indexB As Integer = triangle.v1
+            Dim indexC As Integer = triangle.v2
 
             ' An unknown id stops this triangle midway, so earlier corners may already be
             ' converted; the loop still goes on to the rest.
@@ -116,7 +116,7 @@ Public Class sDtmLite
             mySerializer = New XmlSerializer(Me.GetType())
             myStream = New StreamReader(filename)
             Using myStream
-                importedSDtmLite = DirectCast(mySerializer.Deserialize(myStream), sDtmLite)
+                importedSDtmLite = mySerializer.Deserialize(myStream)
             End Using
 
             ' The dictionary is Friend and so not serialized, hence the rebuild below; ids are not

@@ -116,9 +116,8 @@ Public Class sLinearDimension
 
     Public Function getMidPoint() As sVertexType
         ' For (0,0) and (3,4) this gives (1.5,2,0).
-        Dim ret As New sVertexType(vertex(0).x + (vertex(1).x - vertex(0).x) / 2,
-                                   vertex(0).y + (vertex(1).y - vertex(0).y) / 2, 0)
-        Return ret
+        Return New sVertexType(vertex(0).x + (vertex(1).x - vertex(0).x) / 2,
+                               vertex(0).y + (vertex(1).y - vertex(0).y) / 2, 0)
     End Function
 
     Friend Overrides Sub move(dx As Double, dy As Double, dz As Double)

@@ -124,7 +124,6 @@ Public Class sPointerType
 
             Case sSnapType.INCLINOMETER
                 Dim pen As New Drawing.Pen(Drawing.Brushes.Blue, 2 / transform.scale)
-                Dim size As Double = (15 / transform.scale)
                 Try
                     surf.DrawEllipse(pen, New Drawing.RectangleF(snapX - 2 / transform.scale, -snapY - 2 / transform.scale, 4 / transform.scale, 4 / transform.scale))
                     surf.DrawEllipse(pen, New Drawing.RectangleF(snapX - 2.5 / transform.scale, -snapY - 2.5 / transform.scale, 5 / transform.scale, 5 / transform.scale))

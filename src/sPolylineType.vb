@@ -287,8 +287,7 @@ Public Class sPolylineType
 				sum_z += ver.z
 			Next
 			Dim noOfVers = vertex.Count
-			Dim avgVer = New sVertexType(sum_x / noOfVers, sum_y / noOfVers, sum_z / noOfVers)
-			Return avgVer
+			Return New sVertexType(sum_x / noOfVers, sum_y / noOfVers, sum_z / noOfVers)
 		Else
 			Return Nothing
 		End If

@@ -71,11 +71,7 @@ Public Class sViewport
     Public Function getDrawRectF() As RectangleF
 
         ' Y is flipped. With origin.y 20 and height 5, the rectangle spans -25 to -20.
-        Dim returnRect As New RectangleF(CSng(origin.x), _
-                                         CSng(-origin.y - height), _
-                                         CSng(width), _
-                                         CSng(height))
-        Return returnRect
+        Return New RectangleF(origin.x, -origin.y - height, width, height)
 
     End Function
 

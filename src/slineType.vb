@@ -240,8 +240,7 @@ Public Class slineType
         Dim Angle As Double = plrBet.getAngleDeg
         Dim offV1 As sVertexType = vertex(0).themA_deg(90 - Angle, distance)
         Dim offV2 As sVertexType = vertex(1).themA_deg(90 - Angle, distance)
-        Dim newLine As New slineType(offV1, offV2, layer, color)
-        Return newLine
+        Return New slineType(offV1, offV2, layer, color)
     End Function
     Friend Function modifyExtendToLine(ByRef limitLine As slineType) As Boolean
         Dim IntersectionVertex As sVertexType = calcIntersectionWithLine(limitLine)
