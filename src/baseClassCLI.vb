@@ -2,8 +2,8 @@ Imports System.Drawing
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Base command handler. activeCommand 0 means no command is running. Subclasses override
-''' dispatcher, commit, getSnapPoint and the click hooks.
+''' Base command handler. activeCommand NO_COMMAND means no command is running. Subclasses
+''' override dispatcher, commit, getSnapPoint and the click hooks.
 ''' </summary>
 Public Class baseClassCLI
 
@@ -17,8 +17,8 @@ Public Class baseClassCLI
     Friend flag_RightClickCommits As Boolean = False
     Friend flag_AddVertexAdvances As Boolean = True
     'results
-    Friend LastCommand As Integer = 0
-    Friend activeCommand As Integer = 0
+    Friend LastCommand As Integer = sCommand.NO_COMMAND
+    Friend activeCommand As Integer = sCommand.NO_COMMAND
     Friend activeAccessory As accessory
 
 #Region "EventReceiver callback"
@@ -92,7 +92,7 @@ Public Class baseClassCLI
             activeAccessory.reset()
         End If
         If repeat = False Then
-            activeCommand = 0
+            activeCommand = sCommand.NO_COMMAND
             activeAccessory = Nothing
             flag_RightClickCommits = False
             flag_AddVertexAdvances = True
@@ -157,7 +157,7 @@ Public Class baseClassCLI
     End Function
 
     Friend Function inCommand() As Boolean
-        If activeCommand = 0 Then
+        If activeCommand = sCommand.NO_COMMAND Then
             Return False
         Else
             Return True

@@ -518,7 +518,7 @@ Public Class classDTM
 
                 ' A breakline with a negative endpoint has no line and is skipped.
                 If Not sLineBD Is Nothing Then
-                    If Not sLineBD.calcIntersectionWithLineContained(slinedtm, True, 3) Is Nothing Then
+                    If Not sLineBD.calcIntersectionWithLineContained(slinedtm, True, slineType.INCLUDE_NONE) Is Nothing Then
                         dedge.Value.isAffected = True
                         edgeAffected.Add(dedge.Key)
                     End If

@@ -42,7 +42,7 @@ Public Class classTrigonizer
                     If B.closed Then lastSeg2 += 1
                     For indexseg2 As Integer = 0 To lastSeg2
                         Dim seg2 As slineType = B.getSegmentFromIndex(indexseg2)
-                        Dim newVertex As sVertexType = seg1.calcIntersectionWithLineContained(seg2, True, 3)
+                        Dim newVertex As sVertexType = seg1.calcIntersectionWithLineContained(seg2, True, slineType.INCLUDE_NONE)
                         If newVertex IsNot Nothing Then
                             Dim newImportVertex As New sTopoPointType(newVertex)
                             importedVertices.Add(newImportVertex)
@@ -70,7 +70,7 @@ Public Class classTrigonizer
         For Each genLine As slineType In generatorSurfacesVertical
             For yy = boundBox.Y To boundBox.Y + boundBox.Height Step stepVertical
                 Dim vsegm As New slineType(boundBox.X, yy, boundBox.X + boundBox.Width, yy, "0", "ByLayer")
-                Dim pvert As sVertexType = genLine.calcIntersectionWithLineContained(vsegm, False, 3)
+                Dim pvert As sVertexType = genLine.calcIntersectionWithLineContained(vsegm, False, slineType.INCLUDE_NONE)
                 If pvert IsNot Nothing Then importedVertices.Add(New sTopoPointType(pvert))
             Next
         Next

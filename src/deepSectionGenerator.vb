@@ -115,7 +115,7 @@ Public Class deepSectionGenerator
                     Dim rsegment As slineType = rpp.getSegmentFromIndex(r)
                     For s As Int32 = 0 To srp.maxVertex - 1
                         Dim ssegment As slineType = srp.getSegmentFromIndex(s)
-                        Dim intersection As sVertexType = rsegment.calcIntersectionWithLineContained(ssegment, True, 3)
+                        Dim intersection As sVertexType = rsegment.calcIntersectionWithLineContained(ssegment, True, slineType.INCLUDE_NONE)
                         If Not intersection Is Nothing Then
                             Dim newPoint As New sTopoPointType(intersection)
                             freezedPointsArray.Add(newPoint)

@@ -28,9 +28,9 @@ Public Class sAngularDimension
     Friend textAlligned As Boolean = True
     Friend textDecimals As Integer = 2
     Friend unit As Integer = 0
-    Friend orientation As Integer = 0
+    Friend orientation As Integer = AD_orientation_CLOCKWISE
 
-    Friend arrowStyle As Integer = 1
+    Friend arrowStyle As Integer = LD_endType_ARROW
     Friend arrowSize As Double = 0.5
     Friend useExtLines As Boolean = True
 
@@ -63,7 +63,7 @@ Public Class sAngularDimension
         layer = lay
         color = col
         ' Any orientation outside 0 to 1 becomes clockwise.
-        If (orient > 1 Or orient < 0) Then orient = 0
+        If (orient > 1 Or orient < 0) Then orient = AD_orientation_CLOCKWISE
         orientation = orient
         dimOffset = offset
     End Sub
@@ -132,7 +132,7 @@ Public Class sAngularDimension
         Dim ln As New slineType(ver1, ver2, "0", "ByLayer")
 
         Dim extAngle As Double = 45
-        Dim alignment As Integer = 10
+        Dim alignment As Integer = sTextType.ALIGN_BOTTOM_CENTER
         Dim firstoffset As Double, secondoffset As Double
         firstoffset = 0 : secondoffset = 0
 

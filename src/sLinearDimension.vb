@@ -32,9 +32,9 @@ Public Class sLinearDimension
     Friend textAlligned As Boolean = True
     Friend textDecimals As Integer = 2
     Friend unit As Integer = 0
-    Friend orientation As Integer = 0
+    Friend orientation As Integer = LD_orientation_ALLIGNED
 
-    Friend arrowStyle As Integer = 1
+    Friend arrowStyle As Integer = LD_endType_ARROW
     Friend arrowSize As Double = 0.5
     Friend useJagLine As Boolean = False
     Friend useExtLines As Boolean = True
@@ -59,7 +59,7 @@ Public Class sLinearDimension
         End If
         layer = lay
         color = col
-        If (orient > 2 Or orient < 0) Then orient = 0
+        If (orient > 2 Or orient < 0) Then orient = LD_orientation_ALLIGNED
         orientation = orient
         dimOffset = offset
         textHeight = txtHeight
@@ -333,9 +333,9 @@ Public Class sLinearDimension
         If anglerelativestart < -180 Then anglerelativestart += 180 : inverterway0 = textHeight
 
         hrota = anglerelativestart
-        ' 10 is the default alignment, as sTextType reads it. 1 is used below for horizontal text
-        ' set beside the line.
-        Dim propertyAlignment As Integer = 10, inversionhoffset As Double = 0
+        ' ALIGN_BOTTOM_CENTER is the default alignment. 1 is used below for horizontal text set
+        ' beside the line.
+        Dim propertyAlignment As Integer = sTextType.ALIGN_BOTTOM_CENTER, inversionhoffset As Double = 0
         Select Case orientation
             Case LD_orientation_VERTICAL
                 ' When the text is wider than the span, the full dimension line is drawn so it

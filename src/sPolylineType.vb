@@ -305,7 +305,7 @@ Public Class sPolylineType
 			Else
 				Continue For
 			End If
-			Dim tmpInt = tmpLine.calcIntersectionWithLineContained(xLine, False, 1)
+			Dim tmpInt = tmpLine.calcIntersectionWithLineContained(xLine, False, slineType.INCLUDE_START_ONLY)
 			If Not tmpInt Is Nothing Then
 				Dim contained As Boolean = False
 				If intList.Count > 0 Then
@@ -375,7 +375,7 @@ Public Class sPolylineType
 			Else
 				seg = New slineType(vertex.Item(segIdx), vertex.Item(0), "0", "ByLayer")
 			End If
-			Dim intPnt = seg.calcIntersectionWithLineContained(xLine, False, 1)
+			Dim intPnt = seg.calcIntersectionWithLineContained(xLine, False, slineType.INCLUDE_START_ONLY)
 			If intPnt Is Nothing Then
 				currentPoly.addVertex(seg.vertex(1).clone())
 			Else
@@ -448,7 +448,7 @@ Public Class sPolylineType
 			Else
 				seg = New slineType(vertex.Item(segIdx), vertex.Item(0), "0", "ByLayer")
 			End If
-			Dim intPnt = seg.calcIntersectionWithLineContained(xLine, False, 1)
+			Dim intPnt = seg.calcIntersectionWithLineContained(xLine, False, slineType.INCLUDE_START_ONLY)
 			If Not intPnt Is Nothing Then
 				' A hit on the closing segment of an open polyline is skipped.
 				If segIdx = lastVerIdx And Not closed Then

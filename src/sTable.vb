@@ -104,7 +104,7 @@ Public Class sTable
         If headerText IsNot Nothing Then
             lines.Add(New slineType(d.x, d.y, d.x + width, d.y, layer, color))
             actOrigin = New sVertexType(d.x, d.y - (rowHt * 1.2), 0)
-            texts.Add(New sTextType(headerText, d.x + width / 2, d.y - (textHt * 1.4), textHt * 1.2, 0, layer, color) With {.alignment = 10})
+            texts.Add(New sTextType(headerText, d.x + width / 2, d.y - (textHt * 1.4), textHt * 1.2, 0, layer, color) With {.alignment = sTextType.ALIGN_BOTTOM_CENTER})
         End If
         Dim vertB As New sVertexType(actOrigin.x, actOrigin.y - tableContents.Count * rowHt, 0)
         Dim lineA As New slineType(actOrigin.x, actOrigin.y, actOrigin.x + width, actOrigin.y, layer, color)
@@ -128,7 +128,7 @@ Public Class sTable
                 Dim textA As New sTextType(dataA(j), actOrigin.x + columnsPositions(j) + dy, actOrigin.y - rowHt * i - (textHt * 1.2), textHt, 0, layer, color)
                 Try
                     ' Any failure while centering leaves the left-aligned placement.
-                    If (alignCenter) Then textA.insertP.x = actOrigin.x + columnsPositions(j) + (columnsPositions(j + 1) - columnsPositions(j)) / 2 : textA.alignment = 10
+                    If (alignCenter) Then textA.insertP.x = actOrigin.x + columnsPositions(j) + (columnsPositions(j + 1) - columnsPositions(j)) / 2 : textA.alignment = sTextType.ALIGN_BOTTOM_CENTER
                 Catch ex As Exception
                 End Try
                 texts.Add(textA)
